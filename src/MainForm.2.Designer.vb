@@ -1,0 +1,55 @@
+Partial Class MainForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents StatusStripStatus As System.Windows.Forms.StatusStrip
+    Friend WithEvents ToolStripStatusLabelStatus As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents LabelName As System.Windows.Forms.Label
+    Friend WithEvents DataGridViewParams As System.Windows.Forms.DataGridView
+    Friend WithEvents PictureBoxIcon As System.Windows.Forms.PictureBox
+    Friend WithEvents MenuStripTool As System.Windows.Forms.MenuStrip
+    Friend WithEvents FileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OpenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PasteToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ClearToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OpenLocationToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExitToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents HelpToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ReadmeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents HomepageToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DonateToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AboutToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExportFilesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AllToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents CheckForUpdateToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents CheckToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CopyLinksToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SaveResultsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExtraToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ListContentsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SplitContainerSingleMode As System.Windows.Forms.SplitContainer
+    Friend WithEvents TreeViewDirs As System.Windows.Forms.TreeView
+    Friend WithEvents LabelLoading As System.Windows.Forms.Label
+    Friend WithEvents ListViewFiles As System.Windows.Forms.ListView
+    Friend WithEvents ColumnFiles As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnSize As System.Windows.Forms.ColumnHeader
+    Friend WithEvents AskForPassToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ImageListIcons As System.Windows.Forms.ImageList
+    Friend WithEvents PanelList As System.Windows.Forms.Panel
+    Friend WithEvents TextBoxExFind As PS4PKGViewerNS.TextBoxEx
+    Friend WithEvents ContextMenuStripExtract As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents ExtractToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExtractToToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents CheckIntegrityToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator6 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents PropertiesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator7 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents HideImageToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ReloadToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripStatusLabel1 As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents ExtractPackageToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+End Class
