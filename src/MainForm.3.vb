@@ -23,6 +23,14 @@ Partial Public Class MainForm
         Next
     End Sub
 
+    Private Sub OpenPkgFromArgsOnLoad()
+        OpenPkgThread(My.Application.CommandLineArgs)
+    End Sub
+
+    Private Sub OpenPkgFromArgsOnShown()
+        OpenPkgThread(My.Application.CommandLineArgs)
+    End Sub
+
     Private Sub Main_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
         ResizeListView()
     End Sub
@@ -431,7 +439,7 @@ Partial Public Class MainForm
                         ' Invoke runs each row add on the grid's UI thread, so this also works
                         ' when loading comes from OpenPkgThread.
                         DataGridViewParams.Invoke(New MethodInvoker(Sub()
-                                                                        Dim row = DataGridViewParams.Rows.Add(vr.title, vr.GetDataStr)
+                                                                        Dim row = DataGridViewParams.Rows.Add(vr.name, vr.data)
                                                                         DataGridViewParams.Rows(row).Tag = vr
                                                                     End Sub))
                     Next
@@ -622,6 +630,26 @@ Partial Public Class MainForm
         Dim remaining As Long = br.BaseStream.Length - offset
         If remaining < 0 Then remaining = 0
         Return Math.Min(size, remaining)
+    End Function
+
+    Private Shared Function IsParamSfo(ByVal n As Names) As Boolean
+        Return n.Name = "param.sfo"
+    End Function
+
+    Private Shared Function IsIcon0(ByVal n As Names) As Boolean
+        Return n.Name = "icon0.png"
+    End Function
+
+    Private Shared Function IsIcon1(ByVal n As Names) As Boolean
+        Return n.Name = "icon1.png"
+    End Function
+
+    Private Shared Function IsTrophy00(ByVal n As Names) As Boolean
+        Return n.Name = "trophy/trophy00.trp"
+    End Function
+
+    Private Shared Function IsTrophy01(ByVal n As Names) As Boolean
+        Return n.Name = "trophy/trophy01.trp"
     End Function
 
     Private Sub DataGridViewParams_CellBeginEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellCancelEventArgs) Handles DataGridViewParams.CellBeginEdit

@@ -239,7 +239,7 @@ Partial Public Class MainForm
             ToolsToolStripMenuItem.HideDropDown()
             CheckForUpdateToolStripMenuItem.HideDropDown()
             CheckToolStripMenuItem.Enabled = False
-            m_thread = New Thread(AddressOf CheckPkgUpdate)
+            m_thread = New Thread(AddressOf PkgUpdateCheckerThread)
             m_thread.Name = "PkgUpdateChecker"
             ' The apartment state must be set before Start. It cannot be changed once the thread
             ' runs.
