@@ -371,11 +371,12 @@ Partial Public Class MainForm
                                           Replace("%pkg%", pkgfile), Nothing, False)
         logger.AppendLine(result)
         Dim auto_pass As Boolean = False
-        ' The key file is looked up next to m_pkgfile, not the pkgfile argument, with the path
-        ' lowercased and ".pkg" changed to ".bin". Its bytes are used as the hex passcode.
-        If File.Exists(m_pkgfile.ToLower.Replace(".pkg", ".bin")) Then
+        ' The key file is looked up next to m_pkgfile, not the pkgfile argument, under the
+        ' package's own name with ".bin" in place of its extension, as PassCodeForm saves it. Its
+        ' bytes are used as the hex passcode.
+        If File.Exists(Path.ChangeExtension(m_pkgfile, ".bin")) Then
             auto_pass = True
-            m_passcode = BytesToHex(File.ReadAllBytes(m_pkgfile.ToLower.Replace(".pkg", ".bin")))
+            m_passcode = BytesToHex(File.ReadAllBytes(Path.ChangeExtension(m_pkgfile, ".bin")))
             rp = New RunProcess
             result = rp.RunProc(exe_orbis_tmp, "img_file_list --passcode 00000000000000000000000000000000 --oformat recursive --oformat original_size --oformat long --tmp_path ""%tmp%"" ""%pkg%""".
                                               Replace("00000000000000000000000000000000", m_passcode).

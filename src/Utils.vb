@@ -19,7 +19,7 @@ Module Utils
     ''' A fresh random folder name is chosen once per process, so each run unpacks into its own
     ''' folder. The trailing separator lets file names be appended directly.
     ''' </summary>
-    Public dir_tmp As String = Environment.ExpandEnvironmentVariables("%temp%") + System.IO.Path.DirectorySeparatorChar + System.IO.Path.GetRandomFileName + System.IO.Path.DirectorySeparatorChar
+    Public dir_tmp As String = System.IO.Path.GetTempPath().TrimEnd(System.IO.Path.DirectorySeparatorChar) + System.IO.Path.DirectorySeparatorChar + System.IO.Path.GetRandomFileName + System.IO.Path.DirectorySeparatorChar
     Public dir_ext_tmp As String = dir_tmp + "ext" + System.IO.Path.DirectorySeparatorChar
     Public exe_orbis_tmp As String = dir_tmp + "ps4pub.exe"
     Public exe_di_tmp As String = dir_ext_tmp + "di.exe"
