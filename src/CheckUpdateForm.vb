@@ -84,9 +84,9 @@ Public Class CheckUpdateForm
             TextBoxResults.Text = vbCrLf + "Checking for Update..."
             Dim g_url_api, g_url_meta, g_url_patches, patchesJason, manifestJason, playgoJason As String
             Dim titleid As String = TextBoxTitleId.Text
-            g_url_api = "https://ps4.octolus.net/submit_api?id=XXXX0000_00"
-            g_url_meta = "https://ps4.octolus.net/dataApi?id=XXXX0000_00&env=NP&method=meta"
-            g_url_patches = "https://ps4.octolus.net/dataApi?id=XXXX0000_00&env=NP&method=patches"
+            g_url_api = My.Settings.UpdateServer & "/submit_api?id=XXXX0000_00"
+            g_url_meta = My.Settings.UpdateServer & "/dataApi?id=XXXX0000_00&env=NP&method=meta"
+            g_url_patches = My.Settings.UpdateServer & "/dataApi?id=XXXX0000_00&env=NP&method=patches"
             ' Only the placeholder is replaced, so the "_00" suffix stays after the title id.
             g_url_api = g_url_api.Replace("XXXX0000", titleid)
             g_url_meta = g_url_meta.Replace("XXXX0000", titleid)

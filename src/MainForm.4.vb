@@ -267,9 +267,9 @@ Partial Public Class MainForm
             StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ ( Checking for Update... )")
             Dim titleid As String = m_titleid
             ' The title id replaces the "XXXX0000" token. The "_00" suffix stays on every request.
-            Dim submit As String = "https://ps4.octolus.net/submit_api?id=XXXX0000_00".Replace("XXXX0000", titleid)
-            Dim meta As String = "https://ps4.octolus.net/dataApi?id=XXXX0000_00&env=NP&method=meta".Replace("XXXX0000", titleid)
-            Dim manifest As String = "https://ps4.octolus.net/dataApi?id=XXXX0000_00&env=NP&method=patches".Replace("XXXX0000", titleid)
+            Dim submit As String = My.Settings.UpdateServer & "/submit_api?id=XXXX0000_00".Replace("XXXX0000", titleid)
+            Dim meta As String = My.Settings.UpdateServer & "/dataApi?id=XXXX0000_00&env=NP&method=meta".Replace("XXXX0000", titleid)
+            Dim manifest As String = My.Settings.UpdateServer & "/dataApi?id=XXXX0000_00&env=NP&method=patches".Replace("XXXX0000", titleid)
             Dim res_content As String = ""
             Dim res_manifest As String = ""
             Dim res_playgo As String = ""
