@@ -97,7 +97,7 @@ Partial Public Class MainForm
         If isLinux() = False Then
             System.Diagnostics.Process.Start("explorer", "/select," & m_pkgfile)
         Else
-            System.Diagnostics.Process.Start(Path.GetDirectoryName(m_pkgfile))
+            OpenWithDesktop(Path.GetDirectoryName(m_pkgfile))
         End If
     End Sub
 
@@ -107,7 +107,7 @@ Partial Public Class MainForm
 
     Private Sub ReadmeToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ReadmeToolStripMenuItem.Click
         Try
-            System.Diagnostics.Process.Start(Path.GetDirectoryName(Application.ExecutablePath) & Path.DirectorySeparatorChar & "Readme.txt")
+            OpenWithDesktop(Path.GetDirectoryName(Application.ExecutablePath) & Path.DirectorySeparatorChar & "Readme.txt")
         Catch ex As Exception
             logger.AppendLine(ex.Message)
             MessageBox.Show(ex.Message, "Opening Readme File Failed!", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -116,7 +116,7 @@ Partial Public Class MainForm
 
     Private Sub HomepageToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles HomepageToolStripMenuItem.Click
         Try
-            System.Diagnostics.Process.Start("https://homepage.example/")
+            OpenWithDesktop("https://homepage.example/")
         Catch ex As Exception
             logger.AppendLine(ex.Message)
             MessageBox.Show(ex.Message, "Opening Homepage Link Failed!", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -125,7 +125,7 @@ Partial Public Class MainForm
 
     Private Sub DonateToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles DonateToolStripMenuItem.Click
         Try
-            System.Diagnostics.Process.Start("https://homepage.example/donate")
+            OpenWithDesktop("https://homepage.example/donate")
         Catch ex As Exception
             logger.AppendLine(ex.Message)
             MessageBox.Show(ex.Message, "Opening Donation Link Failed!", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)

@@ -199,6 +199,18 @@ Module Utils
         Return False
     End Function
 
+    ''' <summary>
+    ''' Opens a folder, file or URL with the desktop's default program. On Linux that is xdg-open,
+    ''' which Mono's shell execute never reaches.
+    ''' </summary>
+    Sub OpenWithDesktop(target As String)
+        If isLinux() Then
+            Process.Start(New ProcessStartInfo("xdg-open", """" & target & """") With {.UseShellExecute = False})
+        Else
+            Process.Start(target)
+        End If
+    End Sub
+
     Function Contain(a As Byte(), b As Byte()) As Boolean
         ' True only for two non-empty arrays of equal length with identical bytes. Two empty
         ' arrays give False.
