@@ -437,7 +437,7 @@ Partial Public Class MainForm
         ' This static switch turns off cross-thread checks for every control, which lets PkgLoader
         ' update the form from this worker thread.
         Control.CheckForIllegalCrossThreadCalls = False
-        For Each filename As String In eData.GetData(DataFormats.FileDrop)
+        For Each filename As String In eData.Data.GetData(DataFormats.FileDrop)
             ' Only the first existing file ending in ".pkg" (in any case) is loaded. The rest of
             ' the dropped files are ignored.
             If File.Exists(filename) AndAlso filename.ToLower.EndsWith(".pkg") Then
