@@ -262,9 +262,9 @@ Module Utils
         Dim mcs As MatchCollection = rx.Matches(str)
         If mcs.Count > 0 Then
             For Each mc As Object In mcs
-                stb.AppendLine(mc.Groups("value").Value.Replace("""", ""))
+                stb.Append(mc.Groups("value").Value.Replace("""", "")).Append(vbCrLf)
             Next
-            ' Drops the final two-character line break that AppendLine added, so two matches give
+            ' Drops the final two-character line break added after each match, so two matches give
             ' "a.pkg" + vbCrLf + "b.pkg".
             Return stb.ToString.Substring(0, stb.ToString.Length - 2)
         Else
