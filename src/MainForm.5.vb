@@ -242,7 +242,9 @@ Partial Class MainForm
     End Sub
 
     Private Sub SelectThread()
-        m_SelectThread()
+        ' The folder is listed on the form's own thread: under Mono, controls changed from here
+        ' while the form paints them crash the X11 and GDI+ libraries.
+        Invoke(New MethodInvoker(AddressOf m_SelectThread))
     End Sub
 
     Private Sub m_SelectThread()
