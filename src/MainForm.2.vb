@@ -434,14 +434,14 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub DragDropThread(ByVal eData As Object)
-        ' This static switch turns off cross-thread checks for every control, which lets PkgLoader
-        ' update the form from this worker thread.
+        ' This static switch turns off cross-thread checks for every control. PkgLoader runs on the
+        ' form's own thread: under Mono, controls changed from here while the form paints them crash.
         Control.CheckForIllegalCrossThreadCalls = False
         For Each filename As String In eData.Data.GetData(DataFormats.FileDrop)
             ' Only the first existing file ending in ".pkg" (in any case) is loaded. The rest of
             ' the dropped files are ignored.
             If File.Exists(filename) AndAlso filename.ToLower.EndsWith(".pkg") Then
-                PkgLoader(filename)
+                Invoke(New Action(Of String)(AddressOf PkgLoader), filename)
                 Exit For
             End If
         Next
