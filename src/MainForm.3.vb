@@ -16,7 +16,9 @@ Partial Public Class MainForm
             fn = strItem
 
             If File.Exists(fn) AndAlso fn.ToLower().EndsWith(".pkg") Then
-                PkgLoader(fn)
+                ' BeginInvoke runs PkgLoader on the form's thread: under Mono, a label set from here
+                ' loses its repaint, and Invoke may still run inline while the form is loading.
+                BeginInvoke(New Action(Of String)(AddressOf PkgLoader), fn)
 
                 Exit For
             End If
