@@ -2,8 +2,9 @@
 ' file and runs. The real tool decrypts a package's image with its passcode; this one cannot. It
 ' works on what a package holds in the clear: the entry table and the names entry. It lists,
 ' extracts and verifies the named entries under folder Sc0, and shows the encrypted image as
-' folder Image0 holding only its sce_sys folder, with no files. Its passcode is taken to be the
-' first 16 bytes of the image key entry (id 0x0020) as 32 hex digits, or 32 zeros without one.
+' folder Image0 holding only its sce_sys folder, with no files. Each command asks for the passcode,
+' taken to be the first 16 bytes of the image key entry (id 0x0020) as 32 hex digits, or 32 zeros
+' without one.
 Imports System.IO
 Imports System.Security.Cryptography
 Imports System.Text
@@ -53,6 +54,7 @@ Module Program
                     If Not CheckPasscode(passcode) Then Return 1
                     Return Extract(inpath, positional(1))
                 Case "img_verify"
+                    If Not CheckPasscode(passcode) Then Return 1
                     Return Verify()
             End Select
             Console.WriteLine("Error: unknown command " & args(0))
