@@ -20,7 +20,7 @@ Partial Public Class MainForm
         Else
             ' With nothing selected in the list, the tree selection decides. Only nodes with
             ' children are extracted here.
-            If TreeViewDirs.SelectedNode.Nodes.Count > 0 Then
+            If TreeViewDirs.SelectedNode IsNot Nothing AndAlso TreeViewDirs.SelectedNode.Nodes.Count > 0 Then
                 ' The first root node means the whole package, handled by ExtractAllThread.
                 If TreeViewDirs.Nodes(0).IsSelected Then
                     Extract(m_pkgfile, Path.GetDirectoryName(m_pkgfile) & Path.DirectorySeparatorChar & Path.GetFileNameWithoutExtension(m_pkgfile) & Path.DirectorySeparatorChar, True, False)
@@ -44,9 +44,9 @@ Partial Public Class MainForm
                 .FileName = ListViewFiles.SelectedItems(0).Text
                 If extension.Length > 0 Then
                     ' The filter pairs a label with a pattern. For "param.sfo" it becomes
-                    ' "SFO|.sfo|param.sfo|param.sfo": the upper-case extension without its dot,
+                    ' "SFO|*.sfo|param.sfo|param.sfo": the upper-case extension without its dot,
                     ' then the file's own name.
-                    .Filter = extension.Substring(1, extension.Length - 1).ToUpper & "|" & extension & "|" & filename & "|" & filename
+                    .Filter = extension.Substring(1, extension.Length - 1).ToUpper & "|*" & extension & "|" & filename & "|" & filename
                 End If
                 If .ShowDialog = DialogResult.OK Then
                     Extract(m_pkgfile, .FileName, False, True)
@@ -70,7 +70,7 @@ Partial Public Class MainForm
                         Else
                             Extract(m_pkgfile, .SelectedPath & Path.DirectorySeparatorChar & Path.GetFileNameWithoutExtension(m_pkgfile) & Path.DirectorySeparatorChar, False, False)
                         End If
-                    Else
+                    ElseIf ListViewFiles.SelectedItems.Count > 0 Then
                         Extract(m_pkgfile, .SelectedPath & Path.DirectorySeparatorChar & Path.GetFileNameWithoutExtension(m_pkgfile) & Path.DirectorySeparatorChar, False, False)
                     End If
                 End If
@@ -122,190 +122,205 @@ Partial Public Class MainForm
         ' reach the form's controls without the cross-thread exception.
         Control.CheckForIllegalCrossThreadCalls = False
 
-        Dim exe As String
-        Dim command As String
-        Dim outpath2 As String = outpath
-        ' outpath must end in exactly one separator, which callers always append. For example,
-        ' "C:\out\GAME\" becomes "C:\out\GAME".
-        outpath2 = outpath2.Replace("\", Path.DirectorySeparatorChar).Replace("/", Path.DirectorySeparatorChar)
-        outpath2 = outpath2.Substring(0, outpath2.Length - 1)
-        If Not Directory.Exists(outpath2) Then
-            Directory.CreateDirectory(outpath2)
-        End If
-
-        rp = New RunProcess()
-
-        exe = exe_orbis_tmp
-        ' dir_tmp is expected to end in a separator, and the Substring drops it. --passcode
-        ' receives m_passcode through the last Replace.
-        command = "img_extract --passcode 00000000000000000000000000000000 --tmp_path ""%tmp%"" ""%pkg%"" ""%outpath%""".Replace("%tmp%", dir_tmp.Substring(0, dir_tmp.Length - 1)).Replace("%pkg%", filename).Replace("%outpath%", outpath2).Replace("00000000000000000000000000000000", m_passcode)
-        Dim temp As String = rp.RunProc(exe, command, Nothing, False)
-        logger.AppendLine(temp)
-
-        ' Success is read only from the tool's text output. If neither string appears, the status
-        ' is left as "Extracting File(s)...".
-        If temp.Contains("Image extract succeeded") Then
-            ' Rename extracted folders
-            If single_structure Then
-                Dim src01 As String = outpath & m_titleid
-
-                ' The tool writes Sc0 and Image0 under outpath. Sc0 must move into Image0\sce_sys
-                ' before Image0 is renamed to the title id, or sce_sys would not end up in the
-                ' title-id folder. These paths use outpath, which keeps its trailing separator.
-                Dim src00 As String = outpath & "Sc0"
-                Dim src10 As String = outpath & "Image0"
-                Dim dest10 As String = outpath & "Image0" & Path.DirectorySeparatorChar & "sce_sys"
-                Try
-                    My.Computer.FileSystem.MoveDirectory(src00, dest10, True)
-                    My.Computer.FileSystem.MoveDirectory(src10, src01, True)
-                Catch es As Exception
-                    logger.AppendLine(es.Message)
-                End Try
+        Try
+            Dim exe As String
+            Dim command As String
+            Dim outpath2 As String = outpath
+            ' outpath must end in exactly one separator, which callers always append. For example,
+            ' "C:\out\GAME\" becomes "C:\out\GAME".
+            outpath2 = outpath2.Replace("\", Path.DirectorySeparatorChar).Replace("/", Path.DirectorySeparatorChar)
+            outpath2 = outpath2.Substring(0, outpath2.Length - 1)
+            If Not Directory.Exists(outpath2) Then
+                Directory.CreateDirectory(outpath2)
             End If
-            Call StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ Extracting Complete.")
-        ElseIf temp.Contains("Error") Then
-            Call StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ Error While Extracting Files.")
-        End If
+
+            rp = New RunProcess()
+
+            exe = exe_orbis_tmp
+            ' dir_tmp is expected to end in a separator, and the Substring drops it. --passcode
+            ' receives m_passcode through the last Replace.
+            command = "img_extract --passcode 00000000000000000000000000000000 --tmp_path ""%tmp%"" ""%pkg%"" ""%outpath%""".Replace("%tmp%", dir_tmp.Substring(0, dir_tmp.Length - 1)).Replace("%pkg%", filename).Replace("%outpath%", outpath2).Replace("00000000000000000000000000000000", m_passcode)
+            Dim temp As String = rp.RunProc(exe, command, Nothing, False)
+            logger.AppendLine(temp)
+
+            ' Success is read only from the tool's text output. If neither string appears, the status
+            ' is left as "Extracting File(s)...".
+            If temp.Contains("Image extract succeeded") Then
+                ' Rename extracted folders
+                If single_structure Then
+                    Dim src01 As String = outpath & m_titleid
+
+                    ' The tool writes Sc0 and Image0 under outpath. Sc0 must move into Image0\sce_sys
+                    ' before Image0 is renamed to the title id, or sce_sys would not end up in the
+                    ' title-id folder. These paths use outpath, which keeps its trailing separator.
+                    Dim src00 As String = outpath & "Sc0"
+                    Dim src10 As String = outpath & "Image0"
+                    Dim dest10 As String = outpath & "Image0" & Path.DirectorySeparatorChar & "sce_sys"
+                    Try
+                        My.Computer.FileSystem.MoveDirectory(src00, dest10, True)
+                        My.Computer.FileSystem.MoveDirectory(src10, src01, True)
+                    Catch es As Exception
+                        ' The files are out, but not in the single-structure layout.
+                        logger.AppendLine(es.Message)
+                        Call StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ " & es.Message)
+                        Exit Sub
+                    End Try
+                End If
+                Call StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ Extracting Complete.")
+            ElseIf temp.Contains("Error") Then
+                Call StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ Error While Extracting Files.")
+            End If
+        Catch ex As Exception
+            m_error = True
+            Call StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ " & ex.Message)
+            logger.AppendLine(ex.Message)
+        End Try
     End Sub
 
     Private Sub ExtractSingleThread(filename As String, outpath As String, Optional singlefile As Boolean = False)
         Control.CheckForIllegalCrossThreadCalls = False
-        ' fileerror counts runs whose output says the extract succeeded. foldererror counts runs
-        ' whose output contains "Error".
-        Dim foldererror As Integer, fileerror As Integer
+        Try
+            ' fileerror counts runs whose output says the extract succeeded. foldererror counts runs
+            ' whose output contains "Error".
+            Dim foldererror As Integer, fileerror As Integer
 
-        Dim estring As New System.Text.StringBuilder
-        If ListViewFiles.SelectedItems.Count > 0 Then
-            For Each lvi As ListViewItem In ListViewFiles.SelectedItems
-                ' outpath2 is declared inside the loop, so each item starts again from the base
-                ' outpath.
-                Dim command, fpath, pkgpath As String, outpath2 As String = outpath, isfile As Boolean, exe As String, result As String
-                pkgpath = Nothing
-                ' A non-empty second column marks a file, and an empty one marks a folder. The
-                ' "..." parent entry matches neither branch and leaves pkgpath Nothing, so no tool
-                ' run happens for it.
-                If Not lvi.SubItems(1).Text = "" Then
-                    ' Removing the root-name prefix leaves the path inside the package.
-                    fpath = lvi.Tag.ToString.Replace(m_rootname & "/", "")
-                    estring.Append(fpath)
-                    pkgpath = fpath
-                    isfile = True
-                ElseIf lvi.SubItems(1).Text = "" AndAlso lvi.Tag <> "..." Then
-                    fpath = lvi.Tag.ToString.Replace(m_rootname & "/", "")
-                    estring.AppendLine(fpath)
-                    pkgpath = fpath
-                    isfile = False
-                End If
-                If pkgpath IsNot Nothing Then
-                    ' Paths inside the package are given to the tool with forward slashes.
-                    pkgpath = pkgpath.Replace("\", "/")
-                End If
-                ' The output path is built from the displayed path, before the single-structure
-                ' mapping below renames pkgpath.
-                If Not singlefile Then
+            Dim estring As New System.Text.StringBuilder
+            If ListViewFiles.SelectedItems.Count > 0 Then
+                For Each lvi As ListViewItem In ListViewFiles.SelectedItems
+                    ' outpath2 is declared inside the loop, so each item starts again from the base
+                    ' outpath.
+                    Dim command, fpath, pkgpath As String, outpath2 As String = outpath, isfile As Boolean, exe As String, result As String
+                    pkgpath = Nothing
+                    ' A non-empty second column marks a file, and an empty one marks a folder. The
+                    ' "..." parent entry matches neither branch and leaves pkgpath Nothing, so no tool
+                    ' run happens for it.
+                    If Not lvi.SubItems(1).Text = "" Then
+                        ' Removing the root-name prefix leaves the path inside the package.
+                        fpath = lvi.Tag.ToString.Replace(m_rootname & "/", "")
+                        estring.Append(fpath)
+                        pkgpath = fpath
+                        isfile = True
+                    ElseIf lvi.SubItems(1).Text = "" AndAlso lvi.Tag <> "..." Then
+                        fpath = lvi.Tag.ToString.Replace(m_rootname & "/", "")
+                        estring.AppendLine(fpath)
+                        pkgpath = fpath
+                        isfile = False
+                    End If
+                    If pkgpath IsNot Nothing Then
+                        ' Paths inside the package are given to the tool with forward slashes.
+                        pkgpath = pkgpath.Replace("\", "/")
+                    End If
+                    ' The output path is built from the displayed path, before the single-structure
+                    ' mapping below renames pkgpath.
+                    If Not singlefile Then
+                        outpath2 &= pkgpath
+                        outpath2 = outpath2.Replace("\", Path.DirectorySeparatorChar).Replace("/", Path.DirectorySeparatorChar)
+                        If isfile Then
+                            If Not Directory.Exists(Path.GetDirectoryName(outpath2)) Then
+                                Directory.CreateDirectory(Path.GetDirectoryName(outpath2))
+                            End If
+                        Else
+                            If Not Directory.Exists(outpath2) Then
+                                Directory.CreateDirectory(outpath2)
+                            End If
+                        End If
+                    End If
+                    If pkgpath = Nothing Then
+                    Else
+                        ' The displayed layout is mapped back to the names inside the package. The
+                        ' keystone/about test comes first, so "sce_sys/keystone" becomes
+                        ' "Image0/sce_sys/keystone" and is not renamed. "sce_sys/param.sfo" becomes
+                        ' "Sc0/param.sfo", and "eboot.bin" becomes "Image0/eboot.bin".
+                        If single_structure Then
+                            If pkgpath.ToLower.Contains("/keystone") Or pkgpath.ToLower.Contains("/about") Then
+                                pkgpath = "Image0/" & pkgpath
+                            ElseIf pkgpath.ToLower.Contains("sce_sys") Then
+                                pkgpath = pkgpath.Replace("sce_sys", "Sc0")
+                            Else
+                                pkgpath = "Image0/" & pkgpath
+                            End If
+                        End If
+                        If isfile Then
+                            If Not Directory.Exists(Path.GetDirectoryName(outpath2)) Then
+                                Directory.CreateDirectory(Path.GetDirectoryName(outpath2))
+                            End If
+                        Else
+                            If Not Directory.Exists(outpath2) Then
+                                Directory.CreateDirectory(outpath2)
+                            End If
+                        End If
+                        exe = exe_orbis_tmp
+                        ' The form "pkg":"in_path" limits the extract to one path inside the package.
+                        command = "img_extract --passcode 00000000000000000000000000000000 --tmp_path ""%tmp%"" ""%pkg%"":""%in_path%"" ""%outpath%""".Replace("%tmp%", dir_tmp.Substring(0, dir_tmp.Length - 1)).Replace("%pkg%", filename).Replace("%in_path%", pkgpath).Replace("%outpath%", outpath2).Replace("00000000000000000000000000000000", m_passcode)
+                        rp = New RunProcess()
+                        result = rp.RunProc(exe, command, Nothing, False)
+                        logger.AppendLine(result)
+                        If result.Contains("Image extract succeeded") Then
+                            fileerror += 1
+                        ElseIf result.Contains("Error") Then
+                            foldererror += 1
+                        End If
+                    End If
+                Next
+            Else
+                Dim command, pkgpath, outpath2 As String, exe As String, result As String
+                pkgpath = Nothing : outpath2 = outpath
+                ' Both separators are normalised to "/" for the tool's inner path.
+                pkgpath = TreeViewDirs.SelectedNode.FullPath.Replace(m_rootname & "/", "").Replace("\", "/")
+                ' When the node's path equals the root name, the output goes to outpath without its
+                ' trailing separator. Otherwise the node's path is appended as subfolders.
+                If Not pkgpath = m_rootname Then
                     outpath2 &= pkgpath
                     outpath2 = outpath2.Replace("\", Path.DirectorySeparatorChar).Replace("/", Path.DirectorySeparatorChar)
-                    If isfile Then
-                        If Not Directory.Exists(Path.GetDirectoryName(outpath2)) Then
-                            Directory.CreateDirectory(Path.GetDirectoryName(outpath2))
-                        End If
+                Else
+                    outpath2 = outpath2.Substring(0, outpath2.Length - 1)
+                End If
+                If single_structure Then
+                    If pkgpath.ToLower.Contains("/keystone") Or pkgpath.ToLower.Contains("/about") Then
+                        pkgpath = "Image0/" & pkgpath
+                    ElseIf pkgpath.ToLower.Contains("sce_sys") Then
+                        pkgpath = pkgpath.Replace("sce_sys", "Sc0")
                     Else
-                        If Not Directory.Exists(outpath2) Then
-                            Directory.CreateDirectory(outpath2)
-                        End If
+                        pkgpath = "Image0/" & pkgpath
                     End If
                 End If
-                If pkgpath = Nothing Then
+                If Not Directory.Exists(outpath2) Then
+                    Directory.CreateDirectory(outpath2)
+                End If
+                exe = exe_orbis_tmp
+                ' If pkgpath still equals m_rootname, the whole package is extracted with no inner
+                ' path.
+                If pkgpath = m_rootname Then
+                    command = "img_extract --passcode 00000000000000000000000000000000 --tmp_path ""%tmp%"" ""%pkg%"" ""%outpath%""".Replace("%tmp%", dir_tmp.Substring(0, dir_tmp.Length - 1)).Replace("%pkg%", filename).Replace("%outpath%", outpath2).Replace("00000000000000000000000000000000", m_passcode)
                 Else
-                    ' The displayed layout is mapped back to the names inside the package. The
-                    ' keystone/about test comes first, so "sce_sys/keystone" becomes
-                    ' "Image0/sce_sys/keystone" and is not renamed. "sce_sys/param.sfo" becomes
-                    ' "Sc0/param.sfo", and "eboot.bin" becomes "Image0/eboot.bin".
-                    If single_structure Then
-                        If pkgpath.ToLower.Contains("/keystone") Or pkgpath.ToLower.Contains("/about") Then
-                            pkgpath = "Image0/" & pkgpath
-                        ElseIf pkgpath.ToLower.Contains("sce_sys") Then
-                            pkgpath = pkgpath.Replace("sce_sys", "Sc0")
-                        Else
-                            pkgpath = "Image0/" & pkgpath
-                        End If
-                    End If
-                    If isfile Then
-                        If Not Directory.Exists(Path.GetDirectoryName(outpath2)) Then
-                            Directory.CreateDirectory(Path.GetDirectoryName(outpath2))
-                        End If
-                    Else
-                        If Not Directory.Exists(outpath2) Then
-                            Directory.CreateDirectory(outpath2)
-                        End If
-                    End If
-                    exe = exe_orbis_tmp
-                    ' The form "pkg":"in_path" limits the extract to one path inside the package.
                     command = "img_extract --passcode 00000000000000000000000000000000 --tmp_path ""%tmp%"" ""%pkg%"":""%in_path%"" ""%outpath%""".Replace("%tmp%", dir_tmp.Substring(0, dir_tmp.Length - 1)).Replace("%pkg%", filename).Replace("%in_path%", pkgpath).Replace("%outpath%", outpath2).Replace("00000000000000000000000000000000", m_passcode)
-                    rp = New RunProcess()
-                    result = rp.RunProc(exe, command, Nothing, False)
-                    logger.AppendLine(result)
-                    If result.Contains("Image extract succeeded") Then
-                        fileerror += 1
-                    ElseIf result.Contains("Error") Then
-                        foldererror += 1
-                    End If
                 End If
-            Next
-        Else
-            Dim command, pkgpath, outpath2 As String, exe As String, result As String
-            pkgpath = Nothing : outpath2 = outpath
-            ' Both separators are normalised to "/" for the tool's inner path.
-            pkgpath = TreeViewDirs.SelectedNode.FullPath.Replace(m_rootname & "/", "").Replace("\", "/")
-            ' When the node's path equals the root name, the output goes to outpath without its
-            ' trailing separator. Otherwise the node's path is appended as subfolders.
-            If Not pkgpath = m_rootname Then
-                outpath2 &= pkgpath
-                outpath2 = outpath2.Replace("\", Path.DirectorySeparatorChar).Replace("/", Path.DirectorySeparatorChar)
-            Else
-                outpath2 = outpath2.Substring(0, outpath2.Length - 1)
-            End If
-            If single_structure Then
-                If pkgpath.ToLower.Contains("/keystone") Or pkgpath.ToLower.Contains("/about") Then
-                    pkgpath = "Image0/" & pkgpath
-                ElseIf pkgpath.ToLower.Contains("sce_sys") Then
-                    pkgpath = pkgpath.Replace("sce_sys", "Sc0")
-                Else
-                    pkgpath = "Image0/" & pkgpath
+                rp = New RunProcess()
+                result = rp.RunProc(exe, command, Nothing, False)
+                logger.AppendLine(result)
+                If result.Contains("Image extract succeeded") Then
+                    fileerror += 1
+                ElseIf result.Contains("Error") Then
+                    foldererror += 1
                 End If
             End If
-            If Not Directory.Exists(outpath2) Then
-                Directory.CreateDirectory(outpath2)
-            End If
-            exe = exe_orbis_tmp
-            ' If pkgpath still equals m_rootname, the whole package is extracted with no inner
-            ' path.
-            If pkgpath = m_rootname Then
-                command = "img_extract --passcode 00000000000000000000000000000000 --tmp_path ""%tmp%"" ""%pkg%"" ""%outpath%""".Replace("%tmp%", dir_tmp.Substring(0, dir_tmp.Length - 1)).Replace("%pkg%", filename).Replace("%outpath%", outpath2).Replace("00000000000000000000000000000000", m_passcode)
-            Else
-                command = "img_extract --passcode 00000000000000000000000000000000 --tmp_path ""%tmp%"" ""%pkg%"":""%in_path%"" ""%outpath%""".Replace("%tmp%", dir_tmp.Substring(0, dir_tmp.Length - 1)).Replace("%pkg%", filename).Replace("%in_path%", pkgpath).Replace("%outpath%", outpath2).Replace("00000000000000000000000000000000", m_passcode)
-            End If
-            rp = New RunProcess()
-            result = rp.RunProc(exe, command, Nothing, False)
-            logger.AppendLine(result)
-            If result.Contains("Image extract succeeded") Then
-                fileerror += 1
-            ElseIf result.Contains("Error") Then
-                foldererror += 1
-            End If
-        End If
 
-        ' Failures alongside successes show the failure count. Failures with no success show a
-        ' general error. No failures report completion, even if no run printed the success text.
-        If foldererror > 0 Then
-            If fileerror > 0 Then
-                Call StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ " & "Extracting Complete With # Error(s).".Replace("#", foldererror))
+            ' Failures alongside successes show the failure count. Failures with no success show a
+            ' general error. No failures report completion, even if no run printed the success text.
+            If foldererror > 0 Then
+                If fileerror > 0 Then
+                    Call StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ " & "Extracting Complete With # Error(s).".Replace("#", foldererror))
+                Else
+                    Call StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ Error While Extracting Files.")
+                End If
             Else
-                Call StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ Error While Extracting Files.")
+                Call StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ Extracting Complete.")
             End If
-        Else
-            Call StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ Extracting Complete.")
-        End If
+        Catch ex As Exception
+            m_error = True
+            Call StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ " & ex.Message)
+            logger.AppendLine(ex.Message)
+        End Try
     End Sub
 
     ''' <summary>
@@ -388,7 +403,7 @@ Partial Public Class MainForm
             Call StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, If(m_status.Length > 3, m_status & " ~ Checking Integrity...", "Checking Integrity..."))
             Dim exe, command As String
             exe = exe_orbis_tmp
-            command = "img_verify --passcode 00000000000000000000000000000000 --tmp_path ""%tmp%"" --format_check off --integrity_check on ""%pkg%""".Replace("%tmp%", dir_tmp.Substring(0, dir_tmp.Length - 1)).Replace("%pkg%", filename)
+            command = "img_verify --passcode 00000000000000000000000000000000 --tmp_path ""%tmp%"" --format_check off --integrity_check on ""%pkg%""".Replace("%tmp%", dir_tmp.Substring(0, dir_tmp.Length - 1)).Replace("%pkg%", filename).Replace("00000000000000000000000000000000", m_passcode)
             rp = New RunProcess()
             Dim temp As String = rp.RunProc(exe, command, Nothing, False)
             logger.AppendLine(temp)

@@ -118,6 +118,12 @@ Public Class ExtraMenuTests
         Assert.EndsWith(" ~ Extracting Complete.", Status(form))
         Assert.Equal(PackageMaker.Png(PackageMaker.IconColor), File.ReadAllBytes(Beside("out", "Game", "Sc0", "icon0.png")))
         Assert.True(Directory.Exists(Beside("out", "Game", "Image0", "sce_sys")))
+
+        AnswerFolder(Path.Combine(Utils.m_pkgfile, "out"))
+        Click(form.ExtractPackageToolStripMenuItem)
+        Assert.StartsWith(Utils.m_status & " ~ ", Status(form))
+        Assert.DoesNotContain("Extracting", Status(form))
+        Assert.True(form.ExtraToolStripMenuItem.Enabled)
     End Sub
 
     <Fact>
@@ -146,6 +152,19 @@ Public Class ExtraMenuTests
         Click(form.ExtractToolStripMenuItem)
         Assert.True(File.Exists(Beside("Game", "Sc0", "param.sfo")))
         Assert.EndsWith(" ~ Extracting Complete.", Status(form))
+
+        form.TreeViewDirs.SelectedNode = Nothing
+        Click(form.ExtractToolStripMenuItem)
+        AnswerFolder(Beside("none"))
+        Click(form.ExtractToToolStripMenuItem)
+        Assert.EndsWith(" ~ Extracting Complete.", Status(form))
+
+        DoubleClick(form, "Sc0")
+        Pick(form, "trophy")
+        AnswerFolder(Path.Combine(Utils.m_pkgfile, "to"))
+        Click(form.ExtractToToolStripMenuItem)
+        Assert.DoesNotContain("Extracting", Status(form))
+        Assert.True(form.ExtraToolStripMenuItem.Enabled)
     End Sub
 
     <Fact>
@@ -159,6 +178,12 @@ Public Class ExtraMenuTests
         File.WriteAllBytes(Utils.m_pkgfile, bytes)
         Click(form.CheckIntegrityToolStripMenuItem)
         Assert.EndsWith(" ~ Check Integrity Finished With Error(s).", Status(form))
+
+        form = Listed(New PackageMaker With {.Passcode = Code})
+        File.WriteAllBytes(Beside("Game.bin"), Code)
+        Load(form, Utils.m_pkgfile)
+        Click(form.CheckIntegrityToolStripMenuItem)
+        Assert.EndsWith(" ~ Checking Integrity Successfully Finished.", Status(form))
     End Sub
 
     <Fact>
