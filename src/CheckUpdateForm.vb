@@ -99,7 +99,7 @@ Public Class CheckUpdateForm
             patchesJason = myClient.DownloadString(g_url_patches)
             ' The service reports an unknown title with "error":true. The reply is lowercased
             ' first so letter case does not matter.
-            If patchesJason.ToLower.Contains("""error"":true""") Then
+            If patchesJason.ToLower.Contains("""error"":true") Then
                 TextBoxResults.Text = vbCrLf + "Update not Found."
             Else
                 ' A reply with no manifest URL is also shown as not found.
@@ -168,7 +168,7 @@ Public Class CheckUpdateForm
                     ' version build up in one file. Replies of 50 characters or fewer are skipped,
                     ' including manifest and playgo data that stayed "" because it was never
                     ' fetched.
-                    If Not patchesJason.ToLower.Contains("""error"":true""") Then
+                    If Not patchesJason.ToLower.Contains("""error"":true") Then
                         If patchesJason.Length > 50 Then
                             My.Computer.FileSystem.WriteAllText(savefilejason, patchesJason, True)
                             My.Computer.FileSystem.WriteAllText(savefilejason, "=======================================================================================", True)

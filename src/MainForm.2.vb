@@ -114,7 +114,7 @@ Partial Public Class MainForm
         OpenLocationToolStripMenuItem.Enabled = False
 
         Dim allfilestoolstriptoolcontextitem = New ToolStripMenuItem("All")
-        allfilestoolstriptoolcontextitem.Tag = "All"
+        allfilestoolstriptoolcontextitem.Tag = Nothing
         With allfilestoolstriptoolcontextitem
             AddHandler allfilestoolstriptoolcontextitem.Click, AddressOf ExportAllItem_Click
             ExportFilesToolStripMenuItem.DropDownItems.Add(allfilestoolstriptoolcontextitem)
@@ -195,10 +195,8 @@ Partial Public Class MainForm
 
                                 If Not Directory.Exists(Path.GetDirectoryName(currfilename)) Then Directory.CreateDirectory(Path.GetDirectoryName(currfilename))
                                 s.Seek(currfileinfo.Offset, SeekOrigin.Begin)
-                                ' CreateNew throws if the file already exists. The outer Catch
-                                ' then ends the whole export, and entries after this one are not
-                                ' written.
-                                Using d As New FileStream(currfilename, FileMode.CreateNew, FileAccess.Write, FileShare.Read)
+                                ' Create overwrites a file left by an earlier export.
+                                Using d As New FileStream(currfilename, FileMode.Create, FileAccess.Write, FileShare.Read)
                                     Dim buffer As Byte() = New Byte(CInt(currfileinfo.Size - 1)) {}
                                     Dim read As Integer = s.Read(buffer, 0, buffer.Length)
                                     d.Write(buffer, 0, read)
@@ -405,7 +403,9 @@ Partial Public Class MainForm
             End If
         End If
 
-        ' Temporary files and folders left by package tasks are removed on close.
+        ' Temporary files and folders left by package tasks are removed on close; the running task
+        ' still uses them when the close is cancelled.
+        If e.Cancel Then Exit Sub
         DeleteFiles({exe_orbis_tmp, exe_di_tmp, exe_sc_tmp, paramsfo_tmp})
         DeleteFolders({dir_ext_tmp, dir_tmp}, True)
     End Sub

@@ -62,15 +62,17 @@ Partial Public Class MainForm
     ''' </summary>
     Private Sub PkgMergerThread(ByVal filelist As ArrayList, ByVal ofilename As String)
         Try
-            ' This turns off the cross-thread check, so the worker sets control properties
-            ' directly.
+            ' This turns off the cross-thread check. The menus are still changed on the form's
+            ' thread through Invoke, and StatusStripTextUpdate invokes there by itself.
             Control.CheckForIllegalCrossThreadCalls = False
             StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, "Checking Package For Merging...")
-            FileToolStripMenuItem.Enabled = False
-            ClearToolStripMenuItem.Enabled = False
-            OpenLocationToolStripMenuItem.Enabled = False
-            ReloadToolStripMenuItem.Enabled = False
-            ToolsToolStripMenuItem.Enabled = False
+            Invoke(New MethodInvoker(Sub()
+                                         FileToolStripMenuItem.Enabled = False
+                                         ClearToolStripMenuItem.Enabled = False
+                                         OpenLocationToolStripMenuItem.Enabled = False
+                                         ReloadToolStripMenuItem.Enabled = False
+                                         ToolsToolStripMenuItem.Enabled = False
+                                     End Sub))
             ' The output is opened below with FileMode.CreateNew, which throws if the file exists,
             ' so any earlier result is deleted first.
             If File.Exists(ofilename) Then
@@ -109,11 +111,13 @@ Partial Public Class MainForm
         Catch ex As Exception
             ' Only this failure path turns the menus back on. On success they stay disabled here.
             m_error = True
-            FileToolStripMenuItem.Enabled = True
-            ClearToolStripMenuItem.Enabled = True
-            OpenLocationToolStripMenuItem.Enabled = True
-            ReloadToolStripMenuItem.Enabled = True
-            ToolsToolStripMenuItem.Enabled = True
+            Invoke(New MethodInvoker(Sub()
+                                         FileToolStripMenuItem.Enabled = True
+                                         ClearToolStripMenuItem.Enabled = True
+                                         OpenLocationToolStripMenuItem.Enabled = True
+                                         ReloadToolStripMenuItem.Enabled = True
+                                         ToolsToolStripMenuItem.Enabled = True
+                                     End Sub))
             StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, ex.Message)
             logger.AppendLine(ex.Message)
         End Try
@@ -154,11 +158,13 @@ Partial Public Class MainForm
         Try
             Control.CheckForIllegalCrossThreadCalls = False
             StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, "Checking Package For Splitting...")
-            FileToolStripMenuItem.Enabled = False
-            ClearToolStripMenuItem.Enabled = False
-            OpenLocationToolStripMenuItem.Enabled = False
-            ReloadToolStripMenuItem.Enabled = False
-            ToolsToolStripMenuItem.Enabled = False
+            Invoke(New MethodInvoker(Sub()
+                                         FileToolStripMenuItem.Enabled = False
+                                         ClearToolStripMenuItem.Enabled = False
+                                         OpenLocationToolStripMenuItem.Enabled = False
+                                         ReloadToolStripMenuItem.Enabled = False
+                                         ToolsToolStripMenuItem.Enabled = False
+                                     End Sub))
             If Not Directory.Exists(output) Then Directory.CreateDirectory(output)
 
             Dim pkginfo As New FileInfo(filename)
@@ -207,19 +213,23 @@ Partial Public Class MainForm
                 writer.Close()
                 StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, CInt(Math.Round((CDbl(totalbyteread / size) * 100), 0, MidpointRounding.AwayFromZero)) & "% Splitting...")
             End Using
-            FileToolStripMenuItem.Enabled = True
-            ClearToolStripMenuItem.Enabled = True
-            OpenLocationToolStripMenuItem.Enabled = True
-            ReloadToolStripMenuItem.Enabled = True
-            ToolsToolStripMenuItem.Enabled = True
+            Invoke(New MethodInvoker(Sub()
+                                         FileToolStripMenuItem.Enabled = True
+                                         ClearToolStripMenuItem.Enabled = True
+                                         OpenLocationToolStripMenuItem.Enabled = True
+                                         ReloadToolStripMenuItem.Enabled = True
+                                         ToolsToolStripMenuItem.Enabled = True
+                                     End Sub))
             StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, "Splitting Complete, Package Count %".Replace("%", parts))
         Catch ex As Exception
             m_error = True
-            FileToolStripMenuItem.Enabled = True
-            ClearToolStripMenuItem.Enabled = True
-            OpenLocationToolStripMenuItem.Enabled = True
-            ReloadToolStripMenuItem.Enabled = True
-            ToolsToolStripMenuItem.Enabled = True
+            Invoke(New MethodInvoker(Sub()
+                                         FileToolStripMenuItem.Enabled = True
+                                         ClearToolStripMenuItem.Enabled = True
+                                         OpenLocationToolStripMenuItem.Enabled = True
+                                         ReloadToolStripMenuItem.Enabled = True
+                                         ToolsToolStripMenuItem.Enabled = True
+                                     End Sub))
             StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, ex.Message)
             logger.AppendLine(ex.Message)
         End Try
@@ -278,7 +288,7 @@ Partial Public Class MainForm
             res_content = client.DownloadString(manifest)
             ' Errors are found by a substring test on the lowercased response, not by parsing the
             ' JSON.
-            If res_content.ToLower.Contains("""error"":true""") Then
+            If res_content.ToLower.Contains("""error"":true") Then
                 StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ ( Update not Found )")
             Else
                 Dim res_url As String = GetJasonManifestValue(res_content)
@@ -295,7 +305,7 @@ Partial Public Class MainForm
                         appinf.Append(" - System v").Append(Hex(GetJasonValue(res_content, "system_ver")).Insert(1, ".").Substring(0, 4))
                         appinf.Append(" - Size ").Append(RoundBytes(CULng(Val(GetJasonValue(res_content, "size"))), SizeFormats.Auto, 2))
                         StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, appinf.ToString)
-                        ToolStripStatusLabelStatus.Text &= " )"
+                        Invoke(New MethodInvoker(Sub() ToolStripStatusLabelStatus.Text &= " )"))
                     Else
                         StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ ( This Package Contains The Latest Update )")
                     End If
@@ -305,8 +315,10 @@ Partial Public Class MainForm
                     ' not cleared here.
                     Dim newlink As String = If(Not res_delta Is Nothing, res_delta & vbCrLf & GetJasonManifestPkgValue(res_manifest), GetJasonManifestPkgValue(res_manifest))
                     If Not newlink Is Nothing AndAlso newlink.Length > 0 Then
-                        CopyLinksToolStripMenuItem.Enabled = True
-                        CopyLinksToolStripMenuItem.Tag = newlink
+                        Invoke(New MethodInvoker(Sub()
+                                                     CopyLinksToolStripMenuItem.Enabled = True
+                                                     CopyLinksToolStripMenuItem.Tag = newlink
+                                                 End Sub))
                     End If
                     Dim res_playgo_url As String = GetJasonPlaygoValue(res_content)
                     If Not res_playgo_url Is Nothing Then
@@ -327,7 +339,7 @@ Partial Public Class MainForm
                     Dim manifest_file As String = Path.GetDirectoryName(Application.ExecutablePath) & Path.DirectorySeparatorChar & "title_updates\%tid%_%ver%_manifest.json".Replace("%tid%", titleid).Replace("%ver%", GetJasonValue(res_content, "version")).Replace("\", Path.DirectorySeparatorChar)
                     Dim playgo_file As String = Path.GetDirectoryName(Application.ExecutablePath) & Path.DirectorySeparatorChar & "title_updates\%tid%_%ver%_playgo.json".Replace("%tid%", titleid).Replace("%ver%", GetJasonValue(res_content, "version")).Replace("\", Path.DirectorySeparatorChar)
                     If Not Directory.Exists(updates_folder) Then Directory.CreateDirectory(updates_folder)
-                    If Not res_content.ToLower.Contains("""error"":true""") Then
+                    If Not res_content.ToLower.Contains("""error"":true") Then
                         ' Responses of 50 characters or fewer are skipped, and bodies that were
                         ' never fetched stay "". Each write appends, so repeated checks add to the
                         ' same file, with a separator line after each entry.

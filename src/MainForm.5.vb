@@ -418,7 +418,7 @@ Partial Class MainForm
                             End If
                         End If
                     ElseIf searchString.StartsWith("*.") Or searchString.StartsWith(".") Then
-                        If (pkg.Name.ToLower().EndsWith(searchString.Replace("*.", ".")) Or pkg.Name.ToLower().Contains(searchString.Replace("*.", "."))) Then
+                        If (pkg.Name.ToLower().EndsWith(searchString.ToLower().Replace("*.", ".")) Or pkg.Name.ToLower().Contains(searchString.ToLower().Replace("*.", "."))) Then
                             Dim ext = Path.GetExtension(pkg.FullPath)
                             If pkg.Type = PKGArchive.DataType.File Then
                                 AddItems(Path.GetFileName(pkg.FullPath), RoundBytesFormats.RoundBytes(CULng(pkg.Size), RoundBytesFormats.SizeFormats.Auto, 2), pkg.FullPath, pkg.Size, If(ext.ToLower() = ".png", "png", If(ext.ToLower() = ".sfo", "sfo", If(ext.ToLower() = ".mp4", "mp4", If(ext.ToLower() = ".wav", "wav", "file")))))
@@ -465,7 +465,8 @@ Partial Class MainForm
         item.Tag = tag
         item.SubItems(1).Tag = subitemtag
         item.ImageKey = imgkey
-        ListViewFiles.Items.Add(item)
+        ' The search runs on its own thread; the list is changed on the form's thread.
+        Invoke(New MethodInvoker(Sub() ListViewFiles.Items.Add(item)))
     End Sub
 
 #End Region

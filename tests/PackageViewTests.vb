@@ -141,7 +141,9 @@ Public Class PackageViewTests
         AnswerFile(String.Join(" ", {"Game_2.pkg", "Game_0.pkg", "Game_1.pkg"}.Select(Function(n) """" & Path.Combine(d, n) & """")))
         AnswerFile(Path.Combine(d, "Game.pkg"))
         Dim texts = AnswerMessageBox()
+        Dim offthread = ChangedOffThread(form.FileToolStripMenuItem)
         Click(form.MergePackageToolStripMenuItem)
+        Assert.Empty(offthread)
         Assert.Contains(String.Join(Environment.NewLine, {"Game_0.pkg", "Game_1.pkg", "Game_2.pkg"}), texts.Single)
         Assert.Equal(bytes, File.ReadAllBytes(Path.Combine(d, "Game.pkg")))
         Assert.StartsWith("Merged and Loaded, Size ", Status(form))
@@ -155,7 +157,9 @@ Public Class PackageViewTests
         File.WriteAllBytes(Path.Combine(d, "a.pkg"), New Byte(99) {})
         File.WriteAllBytes(Path.Combine(d, "b.pkg"), New Byte(99) {})
         Dim form = Open()
+        Dim offthread = ChangedOffThread(form.FileToolStripMenuItem)
         CallPrivate(form, "PkgMerger", New ArrayList({Path.Combine(d, "a.pkg"), Path.Combine(d, "b.pkg")}), Path.Combine(d, "ab.pkg"))
+        Assert.Empty(offthread)
         Assert.Equal("Not a valid package! ( Make sure that this is a base PS4 package, not the splited one! )", Status(form))
         Assert.False(File.Exists(Path.Combine(d, "ab.pkg")))
         form.Close()
@@ -176,9 +180,26 @@ Public Class PackageViewTests
             f.Position = f.Length - 1
             f.WriteByte(7)
         End Using
+        ' Closing the window while it splits asks whether to abort; No keeps the window and the
+        ' publishing tool unpacked beside it.
+        Assert.True(Utils.ReExportDat())
+        Dim closer As New System.Windows.Forms.Timer With {.Interval = 1000}
+        AddHandler closer.Tick, Sub()
+                                    closer.Stop()
+                                    form.Close()
+                                End Sub
         AnswerFile(pkg)
-        AnswerFolder(Path.Combine(d, "parts"))
+        Answer(Of FolderBrowserDialogEx)(Sub(f)
+                                             f.SelectedPath = Path.Combine(d, "parts")
+                                             f.AcceptButton.PerformClick()
+                                             closer.Start()
+                                         End Sub)
+        Answer(Of Form)(Sub(f) f.DialogResult = DialogResult.No, "MessageBoxForm")
+        Dim offthread = ChangedOffThread(form.FileToolStripMenuItem)
         Click(form.SplitPackageToolStripMenuItem)
+        Assert.Empty(offthread)
+        Assert.True(form.Visible)
+        Assert.True(File.Exists(Utils.exe_orbis_tmp))
         Assert.Equal("Splitting Complete, Package Count 2", Status(form))
         Assert.Equal(4294967296L, New FileInfo(Path.Combine(d, "parts", "Big_0.pkg")).Length)
         Dim last As Byte() = File.ReadAllBytes(Path.Combine(d, "parts", "Big_1.pkg"))

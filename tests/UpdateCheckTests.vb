@@ -44,7 +44,9 @@ Public Class UpdateCheckTests
     Private Shared Function Checked(ByVal maker As PackageMaker) As MainForm
         Dim form = Open()
         Load(form, maker.Write(Path.Combine(TempDir(), "Game.pkg")))
+        Dim offthread = ChangedOffThread(form.CopyLinksToolStripMenuItem, form.ToolStripStatusLabelStatus)
         Click(form.CheckToolStripMenuItem)
+        Assert.Empty(offthread)
         Return form
     End Function
 

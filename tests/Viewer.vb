@@ -48,6 +48,18 @@ Friend Module Viewer
         Application.DoEvents()
     End Sub
 
+    ''' <summary>Records the name of each of these items whose Enabled or Text changes off the form's thread.</summary>
+    Public Function ChangedOffThread(ByVal ParamArray items As ToolStripItem()) As List(Of String)
+        Dim ui As Thread = Thread.CurrentThread
+        Dim names As New List(Of String)
+        For Each item As ToolStripItem In items
+            Dim record As EventHandler = Sub(s, e) If Thread.CurrentThread IsNot ui Then names.Add(item.Name)
+            AddHandler item.EnabledChanged, record
+            AddHandler item.TextChanged, record
+        Next
+        Return names
+    End Function
+
     ''' <summary>Calls one of the form's private handlers, then waits for what it started.</summary>
     Public Function CallPrivate(ByVal form As Object, ByVal name As String, ParamArray args As Object()) As Object
         Dim m As MethodInfo = form.GetType.GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
