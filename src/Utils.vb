@@ -301,8 +301,8 @@ Module Utils
         ' Nothing in gives Nothing out.
         Dim resized As Bitmap = New Bitmap(imgsize.Width, imgsize.Height)
         Dim canvas As Graphics = Graphics.FromImage(resized)
-        Dim X As Double = imgsize.Height / 2 - img.Height / 2 - 1
-        Dim Y As Double = imgsize.Width / 2 - img.Width / 2 + 1
+        Dim X As Double = imgsize.Width / 2 - img.Width / 2 - 1
+        Dim Y As Double = imgsize.Height / 2 - img.Height / 2 + 1
         canvas.DrawImage(img, New Rectangle(X, Y, img.Width, img.Height))
         canvas.Dispose()
         Return resized

@@ -58,6 +58,19 @@ Public Class PackageRulesTests
     End Sub
 
     <Fact>
+    Public Sub ListIconsSitInTheMiddleOfTheirCanvas()
+        Using wide As New Bitmap(10, 4)
+            Using g As Graphics = Graphics.FromImage(wide)
+                g.Clear(Color.Red)
+            End Using
+            Dim icon As Bitmap = Utils.SetBitmapBackgroundSize(wide, New Size(18, 18))
+            Assert.Equal(Color.Red.ToArgb, icon.GetPixel(3, 8).ToArgb)
+            Assert.Equal(Color.Red.ToArgb, icon.GetPixel(12, 11).ToArgb)
+            Assert.Equal(0, icon.GetPixel(13, 8).A)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub NamesPairWithTheRecordsFromParamSfoOn()
         Dim form = Shown(New PackageMaker With {.Icon0 = False})
         Dim bytes = File.ReadAllBytes(Utils.m_pkgfile)
