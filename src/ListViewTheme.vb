@@ -22,8 +22,8 @@ Public Class ListViewTheme
     ''' </summary>
     Public Shared Sub SetTheme(ByVal listctrl As Object)
         Try
-            ' Only the first character of the OS version string is read.
-            If Val(My.Computer.Info.OSVersion.Substring(0, 1)) >= 6 Then
+            ' Val reads the major version and stops at the second dot, so "10.0.19045.0" gives 10.
+            If Val(My.Computer.Info.OSVersion) >= 6 Then
                 SetWindowTheme(listctrl.Handle, "explorer", Nothing)
                 ' The flag is sent as both mask and value, so only that bit is set.
                 SendMessage(listctrl.Handle, LVM_SETEXTENDEDLISTVIEWSTYLE, TVS_EX_DOUBLEBUFFER, TVS_EX_DOUBLEBUFFER)

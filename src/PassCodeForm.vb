@@ -35,9 +35,10 @@ Public Class PassCodeForm
         ' The file sits beside the package, e.g. "D:\g\A.pkg" gives "D:\g\A.bin".
         Dim bin_file = Path.GetDirectoryName(m_pkgfile) & Path.DirectorySeparatorChar & Path.GetFileNameWithoutExtension(m_pkgfile) & ".bin"
         Try
-            ' Write errors are dropped silently and the dialog stays open.
+            ' On a write error the dialog says so and stays open.
             File.WriteAllBytes(bin_file, HexToBytes(Me.TextBoxPassCode.Text))
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "Saving Passcode Failed!", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
 End Class

@@ -41,7 +41,7 @@ Module RoundBytesFormats
                 Return value & " Bytes"
             End If
         ElseIf format = SizeFormats.BytesOnly Then
-            Return CStr(Math.Round(value / format))
+            Return CStr(value)
         Else
             ' Divides by the unit's byte count and uses the enum name as the label. For example,
             ' 3145728 with MB gives "3 MB".

@@ -146,7 +146,7 @@ Public Class TextBoxEx
     End Property
 
 
-    <DN("MouseOverBackColor"), DE("Set the Button Hover Color"), DV(GetType(Color), "254, 254, 224"), Browsable(True), PG("TextBoxButton")>
+    <DN("MouseOverBackColor"), DE("Set the Button Hover Color"), DV(GetType(Color), "224, 224, 224"), Browsable(True), PG("TextBoxButton")>
     Public Property ButtonHoverColor As Color
         Get
             Return _btn_hovercolor
@@ -302,6 +302,8 @@ Public Class TextBoxEx
                 DirectCast(g, IDisposable).Dispose()
             End If
         End Try
+        bmp.Dispose()
+        temp.Dispose()
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
@@ -317,7 +319,7 @@ Public Class TextBoxEx
 
 
         ' here you can override text rendering code. 
-        Dim f As New System.Drawing.Font(Font.Name, Font.Size, If(_cue_italic, FontStyle.Italic, Font.Style) Or If(_cue_bold, FontStyle.Bold, Nothing))
+        Dim f As New System.Drawing.Font(_cue_font.Name, _cue_font.Size, If(_cue_italic, FontStyle.Italic, _cue_font.Style) Or If(_cue_bold, FontStyle.Bold, Nothing))
         Dim r As Rectangle = Me.DisplayRectangle
         Dim s As StringFormat = New StringFormat()
         s.FormatFlags = StringFormatFlags.NoWrap
@@ -341,6 +343,7 @@ Public Class TextBoxEx
             If _cue_onmouseclick Or ((_cue_onmouseclick Or mClick) = False) Then
                 Dim br As New SolidBrush(_cue_color)
                 e.Graphics.DrawString(_cue, f, br, r, s)
+                br.Dispose()
             End If
         End If
         If _btn_enabled Then
@@ -365,10 +368,13 @@ Public Class TextBoxEx
             End If
         Else
             ' Removing a button that is not a child does nothing, so this is harmless on every
-            ' repaint.
+            ' repaint. When the button goes, the right margin kept for it is given back.
+            If Controls.Contains(TextBoxButton) Then SendMessage(Me.Handle, 211, New IntPtr(2), IntPtr.Zero)
             Me.Controls.Remove(TextBoxButton)
 
         End If
+        f.Dispose()
+        s.Dispose()
         Me.SetStyle(ControlStyles.UserPaint, False)
     End Sub
 
