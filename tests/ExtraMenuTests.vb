@@ -34,6 +34,13 @@ Public Class ExtraMenuTests
         Return Path.Combine({Path.GetDirectoryName(Utils.m_pkgfile)}.Concat(parts).ToArray)
     End Function
 
+    ''' <summary>An extract into a folder that cannot be made shows the error, and the menus come back.</summary>
+    Private Shared Sub AssertExtractFailed(ByVal form As MainForm)
+        Assert.StartsWith(Utils.m_status & " ~ ", Status(form))
+        Assert.DoesNotContain("Extracting", Status(form))
+        Assert.True(form.ExtraToolStripMenuItem.Enabled)
+    End Sub
+
     <Fact>
     Public Sub ListContentsShowsFoldersAndFiles()
         Dim form = Listed(New PackageMaker)
@@ -121,9 +128,7 @@ Public Class ExtraMenuTests
 
         AnswerFolder(Path.Combine(Utils.m_pkgfile, "out"))
         Click(form.ExtractPackageToolStripMenuItem)
-        Assert.StartsWith(Utils.m_status & " ~ ", Status(form))
-        Assert.DoesNotContain("Extracting", Status(form))
-        Assert.True(form.ExtraToolStripMenuItem.Enabled)
+        AssertExtractFailed(form)
     End Sub
 
     <Fact>
@@ -163,8 +168,7 @@ Public Class ExtraMenuTests
         Pick(form, "trophy")
         AnswerFolder(Path.Combine(Utils.m_pkgfile, "to"))
         Click(form.ExtractToToolStripMenuItem)
-        Assert.DoesNotContain("Extracting", Status(form))
-        Assert.True(form.ExtraToolStripMenuItem.Enabled)
+        AssertExtractFailed(form)
     End Sub
 
     <Fact>
