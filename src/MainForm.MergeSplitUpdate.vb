@@ -4,8 +4,6 @@ Imports System.Threading
 Imports System.Net
 Imports System.Net.Security
 
-Imports PS4PKGViewerNS.GetConsoleTypeInfo
-Imports PS4PKGViewerNS.PKGFormats
 Imports PS4PKGViewerNS.RoundBytesFormats
 Imports PS4PKGViewerNS.Utils
 

@@ -1,10 +1,4 @@
-Imports System.ComponentModel
-
-Imports System.Security.Cryptography.X509Certificates
-
 Imports System.IO
-Imports System.Runtime.CompilerServices
-
 
 Partial Public Class MainForm
     Inherits System.Windows.Forms.Form
