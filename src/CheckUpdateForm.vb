@@ -82,7 +82,7 @@ Public Class CheckUpdateForm
         System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
         Try
             TextBoxResults.Text = vbCrLf + "Checking for Update..."
-            Dim g_url_api, g_url_meta, g_url_patches, patchesJason, manifestJason, playgoJason As String
+            Dim g_url_api, g_url_meta, g_url_patches, patchesJson, manifestJson, playgoJson As String
             Dim titleid As String = TextBoxTitleId.Text
             g_url_api = My.Settings.UpdateServer & "/submit_api?id=XXXX0000_00"
             g_url_meta = My.Settings.UpdateServer & "/dataApi?id=XXXX0000_00&env=NP&method=meta"
@@ -91,25 +91,25 @@ Public Class CheckUpdateForm
             g_url_api = g_url_api.Replace("XXXX0000", titleid)
             g_url_meta = g_url_meta.Replace("XXXX0000", titleid)
             g_url_patches = g_url_patches.Replace("XXXX0000", titleid)
-            patchesJason = ""
-            manifestJason = ""
-            playgoJason = ""
+            patchesJson = ""
+            manifestJson = ""
+            playgoJson = ""
             Dim myClient As WebClient = New WebClient
             myClient.Encoding = Encoding.UTF8
-            patchesJason = myClient.DownloadString(g_url_patches)
+            patchesJson = myClient.DownloadString(g_url_patches)
             ' The service reports an unknown title with "error":true. The reply is lowercased
             ' first so letter case does not matter.
-            If patchesJason.ToLower.Contains("""error"":true") Then
+            If patchesJson.ToLower.Contains("""error"":true") Then
                 TextBoxResults.Text = vbCrLf + "Update not Found."
             Else
                 ' A reply with no manifest URL is also shown as not found.
-                Dim g_url_manifest As String = GetJasonManifestValue(patchesJason)
+                Dim g_url_manifest As String = GetJsonManifestValue(patchesJson)
                 If Not g_url_manifest Is Nothing Then
-                    manifestJason = myClient.DownloadString(g_url_manifest)
+                    manifestJson = myClient.DownloadString(g_url_manifest)
                     Dim manifestPkg As String : Dim dp As String
                     Dim resultsbuild As New StringBuilder()
                     Dim region As String = ""
-                    Dim concid As String = GetJasonValue(patchesJason, "content_id")
+                    Dim concid As String = GetJsonValue(patchesJson, "content_id")
                     ' The region comes from the content id prefix. Unknown prefixes leave region
                     ' empty, and the Region part is then left out.
                     If concid.ToUpper.StartsWith("UP") Then
@@ -125,30 +125,30 @@ Public Class CheckUpdateForm
                         region = "( KO )".Replace("( ", "").Replace(" )", "")
                     End If
                     resultsbuild.AppendLine()
-                    resultsbuild.Append("Found an Update for """ & GetJasonValue(patchesJason, "title").Replace("\u2122", "™").Replace("\u0025", "%").Replace("\u00AE", "®").Replace("\u0025", "%") & """")
+                    resultsbuild.Append("Found an Update for """ & GetJsonValue(patchesJson, "title").Replace("\u2122", "™").Replace("\u0025", "%").Replace("\u00AE", "®").Replace("\u0025", "%") & """")
                     resultsbuild.AppendLine.AppendLine()
-                    resultsbuild.Append("v" + GetJasonValue(patchesJason, "version"))
+                    resultsbuild.Append("v" + GetJsonValue(patchesJson, "version"))
                     ' system_ver is decimal. For example, 84213760 gives Hex "5050000", then
                     ' "5.050000", shown as "5.05". Fewer than 3 hex digits makes Substring throw,
                     ' and the outer Catch then shows that message.
-                    resultsbuild.Append(" - System v" + Hex(GetJasonValue(patchesJason, "system_ver")).Insert(1, ".").Substring(0, 4))
+                    resultsbuild.Append(" - System v" + Hex(GetJsonValue(patchesJson, "system_ver")).Insert(1, ".").Substring(0, 4))
                     If region.Length > 0 Then resultsbuild.Append(" - " + region + " Region")
                     ' Val returns 0 for a missing or non-numeric size, which shows "0 Bytes".
-                    resultsbuild.Append(" - Size " & RoundBytes(CULng(Val(GetJasonValue(patchesJason, "size"))), SizeFormats.Auto, 2))
+                    resultsbuild.Append(" - Size " & RoundBytes(CULng(Val(GetJsonValue(patchesJson, "size"))), SizeFormats.Auto, 2))
                     TextBoxResults.Text = resultsbuild.ToString
-                    dp = GetJasonDPValue(patchesJason)
+                    dp = GetJsonDPValue(patchesJson)
                     ' When present, the delta link goes on the first line, followed by the
                     ' manifest package links.
-                    manifestPkg = If(Not dp Is Nothing, dp & vbCrLf & GetJasonManifestPkgValue(manifestJason), GetJasonManifestPkgValue(manifestJason))
+                    manifestPkg = If(Not dp Is Nothing, dp & vbCrLf & GetJsonManifestPkgValue(manifestJson), GetJsonManifestPkgValue(manifestJson))
                     If manifestPkg IsNot Nothing Then
                         If manifestPkg.Length > 0 Then
                             ButtonCopyLinks.Enabled = True
                             ButtonCopyLinks.Tag = manifestPkg
                         End If
                     End If
-                    Dim playgoJason1 As String = GetJasonPlaygoValue(patchesJason)
-                    If Not playgoJason1 Is Nothing Then
-                        playgoJason = myClient.DownloadString(playgoJason1)
+                    Dim playgoJson1 As String = GetJsonPlaygoValue(patchesJson)
+                    If Not playgoJson1 Is Nothing Then
+                        playgoJson = myClient.DownloadString(playgoJson1)
                     End If
                 Else
                     TextBoxResults.Text = vbCrLf + "Update not Found."
@@ -160,25 +160,25 @@ Public Class CheckUpdateForm
                     Dim savefolder As String = IO.Path.GetDirectoryName(Application.ExecutablePath) + IO.Path.DirectorySeparatorChar + "title_updates"
                     ' Replace acts only on the literal, so the tokens are filled before the parts
                     ' are joined.
-                    Dim savefilejason As String = IO.Path.GetDirectoryName(Application.ExecutablePath) + IO.Path.DirectorySeparatorChar + "title_updates\%tid%_%ver%_info.json".Replace("%tid%", titleid).Replace("%ver%", GetJasonValue(patchesJason, "version")).Replace("\", IO.Path.DirectorySeparatorChar)
-                    Dim savefilemanifest As String = IO.Path.GetDirectoryName(Application.ExecutablePath) + IO.Path.DirectorySeparatorChar + "title_updates\%tid%_%ver%_manifest.json".Replace("%tid%", titleid).Replace("%ver%", GetJasonValue(patchesJason, "version")).Replace("\", IO.Path.DirectorySeparatorChar)
-                    Dim savefilepk5 As String = IO.Path.GetDirectoryName(Application.ExecutablePath) + IO.Path.DirectorySeparatorChar + "title_updates\%tid%_%ver%_playgo.json".Replace("%tid%", titleid).Replace("%ver%", GetJasonValue(patchesJason, "version")).Replace("\", IO.Path.DirectorySeparatorChar)
+                    Dim savefilejson As String = IO.Path.GetDirectoryName(Application.ExecutablePath) + IO.Path.DirectorySeparatorChar + "title_updates\%tid%_%ver%_info.json".Replace("%tid%", titleid).Replace("%ver%", GetJsonValue(patchesJson, "version")).Replace("\", IO.Path.DirectorySeparatorChar)
+                    Dim savefilemanifest As String = IO.Path.GetDirectoryName(Application.ExecutablePath) + IO.Path.DirectorySeparatorChar + "title_updates\%tid%_%ver%_manifest.json".Replace("%tid%", titleid).Replace("%ver%", GetJsonValue(patchesJson, "version")).Replace("\", IO.Path.DirectorySeparatorChar)
+                    Dim savefilepk5 As String = IO.Path.GetDirectoryName(Application.ExecutablePath) + IO.Path.DirectorySeparatorChar + "title_updates\%tid%_%ver%_playgo.json".Replace("%tid%", titleid).Replace("%ver%", GetJsonValue(patchesJson, "version")).Replace("\", IO.Path.DirectorySeparatorChar)
                     If Not IO.Directory.Exists(savefolder) Then IO.Directory.CreateDirectory(savefolder)
                     ' Each reply is appended with a separator, so repeated checks of one title and
                     ' version build up in one file. Replies of 50 characters or fewer are skipped,
                     ' including manifest and playgo data that stayed "" because it was never
                     ' fetched.
-                    If Not patchesJason.ToLower.Contains("""error"":true") Then
-                        If patchesJason.Length > 50 Then
-                            My.Computer.FileSystem.WriteAllText(savefilejason, patchesJason, True)
-                            My.Computer.FileSystem.WriteAllText(savefilejason, "=======================================================================================", True)
+                    If Not patchesJson.ToLower.Contains("""error"":true") Then
+                        If patchesJson.Length > 50 Then
+                            My.Computer.FileSystem.WriteAllText(savefilejson, patchesJson, True)
+                            My.Computer.FileSystem.WriteAllText(savefilejson, "=======================================================================================", True)
                         End If
-                        If manifestJason.Length > 50 Then
-                            My.Computer.FileSystem.WriteAllText(savefilemanifest, manifestJason, True)
+                        If manifestJson.Length > 50 Then
+                            My.Computer.FileSystem.WriteAllText(savefilemanifest, manifestJson, True)
                             My.Computer.FileSystem.WriteAllText(savefilemanifest, "=======================================================================================", True)
                         End If
-                        If playgoJason.Length > 50 Then
-                            My.Computer.FileSystem.WriteAllText(savefilepk5, playgoJason, True)
+                        If playgoJson.Length > 50 Then
+                            My.Computer.FileSystem.WriteAllText(savefilepk5, playgoJson, True)
                             My.Computer.FileSystem.WriteAllText(savefilepk5, "=======================================================================================", True)
                         End If
                     End If

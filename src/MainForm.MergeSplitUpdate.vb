@@ -289,36 +289,36 @@ Partial Public Class MainForm
             If res_content.ToLower.Contains("""error"":true") Then
                 StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ ( Update not Found )")
             Else
-                Dim res_url As String = GetJasonManifestValue(res_content)
+                Dim res_url As String = GetJsonManifestValue(res_content)
                 If Not res_url Is Nothing Then
                     res_manifest = client.DownloadString(res_url)
                     Dim appinf As New StringBuilder
                     ' An update is reported only when the latest version differs from both appver
                     ' and ver.
-                    If GetJasonValue(res_content, "version") <> appver AndAlso GetJasonValue(res_content, "version") <> ver Then
+                    If GetJsonValue(res_content, "version") <> appver AndAlso GetJsonValue(res_content, "version") <> ver Then
                         appinf.Append(m_status)
-                        appinf.Append(" ~ ( Found an Update v").Append(GetJasonValue(res_content, "version"))
+                        appinf.Append(" ~ ( Found an Update v").Append(GetJsonValue(res_content, "version"))
                         ' For example, a system_ver of 84213760 gives Hex "5050000", then
                         ' "5.050000" after the insert, then "5.05" after Substring(0, 4).
-                        appinf.Append(" - System v").Append(Hex(GetJasonValue(res_content, "system_ver")).Insert(1, ".").Substring(0, 4))
-                        appinf.Append(" - Size ").Append(RoundBytes(CULng(Val(GetJasonValue(res_content, "size"))), SizeFormats.Auto, 2))
+                        appinf.Append(" - System v").Append(Hex(GetJsonValue(res_content, "system_ver")).Insert(1, ".").Substring(0, 4))
+                        appinf.Append(" - Size ").Append(RoundBytes(CULng(Val(GetJsonValue(res_content, "size"))), SizeFormats.Auto, 2))
                         StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, appinf.ToString)
                         Invoke(New MethodInvoker(Sub() ToolStripStatusLabelStatus.Text &= " )"))
                     Else
                         StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ ( This Package Contains The Latest Update )")
                     End If
-                    Dim res_delta As String = GetJasonDPValue(res_content)
+                    Dim res_delta As String = GetJsonDPValue(res_content)
                     ' Any delta link goes first, followed by the package links from the manifest
                     ' on a new line. The Tag also makes the Tools menu say "Re-Check", and it is
                     ' not cleared here.
-                    Dim newlink As String = If(Not res_delta Is Nothing, res_delta & vbCrLf & GetJasonManifestPkgValue(res_manifest), GetJasonManifestPkgValue(res_manifest))
+                    Dim newlink As String = If(Not res_delta Is Nothing, res_delta & vbCrLf & GetJsonManifestPkgValue(res_manifest), GetJsonManifestPkgValue(res_manifest))
                     If Not newlink Is Nothing AndAlso newlink.Length > 0 Then
                         Invoke(New MethodInvoker(Sub()
                                                      CopyLinksToolStripMenuItem.Enabled = True
                                                      CopyLinksToolStripMenuItem.Tag = newlink
                                                  End Sub))
                     End If
-                    Dim res_playgo_url As String = GetJasonPlaygoValue(res_content)
+                    Dim res_playgo_url As String = GetJsonPlaygoValue(res_content)
                     If Not res_playgo_url Is Nothing Then
                         res_playgo = client.DownloadString(res_playgo_url)
                     End If
@@ -333,9 +333,9 @@ Partial Public Class MainForm
                     Dim updates_folder As String = Path.GetDirectoryName(Application.ExecutablePath) & Path.DirectorySeparatorChar & "title_updates"
                     ' The title id and version are filled in before "\" is swapped for the
                     ' platform separator.
-                    Dim content_file As String = Path.GetDirectoryName(Application.ExecutablePath) & Path.DirectorySeparatorChar & "title_updates\%tid%_%ver%_info.json".Replace("%tid%", titleid).Replace("%ver%", GetJasonValue(res_content, "version")).Replace("\", Path.DirectorySeparatorChar)
-                    Dim manifest_file As String = Path.GetDirectoryName(Application.ExecutablePath) & Path.DirectorySeparatorChar & "title_updates\%tid%_%ver%_manifest.json".Replace("%tid%", titleid).Replace("%ver%", GetJasonValue(res_content, "version")).Replace("\", Path.DirectorySeparatorChar)
-                    Dim playgo_file As String = Path.GetDirectoryName(Application.ExecutablePath) & Path.DirectorySeparatorChar & "title_updates\%tid%_%ver%_playgo.json".Replace("%tid%", titleid).Replace("%ver%", GetJasonValue(res_content, "version")).Replace("\", Path.DirectorySeparatorChar)
+                    Dim content_file As String = Path.GetDirectoryName(Application.ExecutablePath) & Path.DirectorySeparatorChar & "title_updates\%tid%_%ver%_info.json".Replace("%tid%", titleid).Replace("%ver%", GetJsonValue(res_content, "version")).Replace("\", Path.DirectorySeparatorChar)
+                    Dim manifest_file As String = Path.GetDirectoryName(Application.ExecutablePath) & Path.DirectorySeparatorChar & "title_updates\%tid%_%ver%_manifest.json".Replace("%tid%", titleid).Replace("%ver%", GetJsonValue(res_content, "version")).Replace("\", Path.DirectorySeparatorChar)
+                    Dim playgo_file As String = Path.GetDirectoryName(Application.ExecutablePath) & Path.DirectorySeparatorChar & "title_updates\%tid%_%ver%_playgo.json".Replace("%tid%", titleid).Replace("%ver%", GetJsonValue(res_content, "version")).Replace("\", Path.DirectorySeparatorChar)
                     If Not Directory.Exists(updates_folder) Then Directory.CreateDirectory(updates_folder)
                     If Not res_content.ToLower.Contains("""error"":true") Then
                         ' Responses of 50 characters or fewer are skipped, and bodies that were

@@ -232,7 +232,7 @@ Module Utils
         Return txt.ToString
     End Function
 
-    Function GetJasonManifestValue(str As String) As String
+    Function GetJsonManifestValue(str As String) As String
         ' The greedy ".+" runs to the last ".json" on the line, because "." does not cross line
         ' breaks. The Replace undoes JSON's escaped slashes.
         Dim rx As Regex = New Regex("(?<val>(\bhttp)).+(\.\bjson)", RegexOptions.IgnoreCase)
@@ -244,7 +244,7 @@ Module Utils
         End If
     End Function
 
-    Function GetJasonPlaygoValue(str As String) As String
+    Function GetJsonPlaygoValue(str As String) As String
         Dim rx As Regex = New Regex("(?<val>(\bhttp)).+(\.\bxml)", RegexOptions.IgnoreCase)
         Dim mc As Match = rx.Match(str)
         If mc.Success Then
@@ -254,7 +254,7 @@ Module Utils
         End If
     End Function
 
-    Function GetJasonManifestPkgValue(str As String) As String
+    Function GetJsonManifestPkgValue(str As String) As String
         Dim stb As Text.StringBuilder = New Text.StringBuilder
         ' The lazy "(.+?)" makes each match stop at its first ".pkg", so several URLs on one line
         ' are found separately.
@@ -272,7 +272,7 @@ Module Utils
         End If
     End Function
 
-    Function GetJasonDPValue(str As String) As String
+    Function GetJsonDPValue(str As String) As String
         Dim rx As Regex = New Regex("(?<val>(\bhttp)).+(\.\bpkg)", RegexOptions.IgnoreCase)
         Dim mc As Match = rx.Match(str)
         If mc.Success Then
@@ -282,7 +282,7 @@ Module Utils
         End If
     End Function
 
-    Function GetJasonValue(str As String, name As String) As String
+    Function GetJsonValue(str As String, name As String) As String
         ' The name is inserted into the pattern unescaped, so regex metacharacters in it take
         ' effect. At least one whitespace character must follow the colon. The value runs to the
         ' last quote on the line, and every quote is then removed.
