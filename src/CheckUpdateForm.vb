@@ -146,9 +146,9 @@ Public Class CheckUpdateForm
                             ButtonCopyLinks.Tag = manifestPkg
                         End If
                     End If
-                    Dim playgoJson1 As String = GetJsonPlaygoValue(patchesJson)
-                    If Not playgoJson1 Is Nothing Then
-                        playgoJson = myClient.DownloadString(playgoJson1)
+                    Dim playgoUrl As String = GetJsonPlaygoValue(patchesJson)
+                    If Not playgoUrl Is Nothing Then
+                        playgoJson = myClient.DownloadString(playgoUrl)
                     End If
                 Else
                     TextBoxResults.Text = vbCrLf + "Update not Found."
@@ -162,7 +162,7 @@ Public Class CheckUpdateForm
                     ' are joined.
                     Dim savefilejson As String = IO.Path.GetDirectoryName(Application.ExecutablePath) + IO.Path.DirectorySeparatorChar + "title_updates\%tid%_%ver%_info.json".Replace("%tid%", titleid).Replace("%ver%", GetJsonValue(patchesJson, "version")).Replace("\", IO.Path.DirectorySeparatorChar)
                     Dim savefilemanifest As String = IO.Path.GetDirectoryName(Application.ExecutablePath) + IO.Path.DirectorySeparatorChar + "title_updates\%tid%_%ver%_manifest.json".Replace("%tid%", titleid).Replace("%ver%", GetJsonValue(patchesJson, "version")).Replace("\", IO.Path.DirectorySeparatorChar)
-                    Dim savefilepk5 As String = IO.Path.GetDirectoryName(Application.ExecutablePath) + IO.Path.DirectorySeparatorChar + "title_updates\%tid%_%ver%_playgo.json".Replace("%tid%", titleid).Replace("%ver%", GetJsonValue(patchesJson, "version")).Replace("\", IO.Path.DirectorySeparatorChar)
+                    Dim savefileplaygo As String = IO.Path.GetDirectoryName(Application.ExecutablePath) + IO.Path.DirectorySeparatorChar + "title_updates\%tid%_%ver%_playgo.json".Replace("%tid%", titleid).Replace("%ver%", GetJsonValue(patchesJson, "version")).Replace("\", IO.Path.DirectorySeparatorChar)
                     If Not IO.Directory.Exists(savefolder) Then IO.Directory.CreateDirectory(savefolder)
                     ' Each reply is appended with a separator, so repeated checks of one title and
                     ' version build up in one file. Replies of 50 characters or fewer are skipped,
@@ -178,8 +178,8 @@ Public Class CheckUpdateForm
                             My.Computer.FileSystem.WriteAllText(savefilemanifest, "=======================================================================================", True)
                         End If
                         If playgoJson.Length > 50 Then
-                            My.Computer.FileSystem.WriteAllText(savefilepk5, playgoJson, True)
-                            My.Computer.FileSystem.WriteAllText(savefilepk5, "=======================================================================================", True)
+                            My.Computer.FileSystem.WriteAllText(savefileplaygo, playgoJson, True)
+                            My.Computer.FileSystem.WriteAllText(savefileplaygo, "=======================================================================================", True)
                         End If
                     End If
                 End If

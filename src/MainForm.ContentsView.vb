@@ -165,7 +165,7 @@ Partial Class MainForm
             lvctrl.Items.Add(item)
         End If
 
-        Dim searchRoot As String
+        Dim ext As String
         Dim searchResults As List(Of PKGArchive) = Utils.PkgCabinet.FindAll(Function(i) i.Folder = rootname)
         ' Folders are added in a first pass and files in a second, so folders always appear at the
         ' top.
@@ -184,13 +184,13 @@ Partial Class MainForm
         Next
         Dim counter As Integer = 0
         For Each p As PKGArchive In searchResults
-            searchRoot = Path.GetExtension(p.FullPath)
+            ext = Path.GetExtension(p.FullPath)
             If p.Type = PKGArchive.DataType.File Then
                 item = New ListViewItem(Path.GetFileName(p.FullPath))
                 item.SubItems.Add(RoundBytesFormats.RoundBytes(CULng(p.Size), RoundBytesFormats.SizeFormats.Auto, 2))
                 item.Tag = p.FullPath
                 item.SubItems(1).Tag = p.Size
-                item.ImageKey = If(searchRoot.ToLower() = ".png", "png", If(searchRoot.ToLower() = ".sfo", "sfo", If(searchRoot.ToLower() = ".mp4", "mp4", If(searchRoot.ToLower() = ".wav", "wav", "file"))))
+                item.ImageKey = If(ext.ToLower() = ".png", "png", If(ext.ToLower() = ".sfo", "sfo", If(ext.ToLower() = ".mp4", "mp4", If(ext.ToLower() = ".wav", "wav", "file"))))
                 lvctrl.Items.Add(item)
                 filescount += 1
                 If counter >= 250 Then
@@ -233,7 +233,7 @@ Partial Class MainForm
     ''' the thread reads it from there.
     ''' </summary>
     Private Sub TreeViewDirsSelect()
-        Utils.m_backwordpath = TreeViewDirs.SelectedNode.FullPath
+        Utils.m_currentpath = TreeViewDirs.SelectedNode.FullPath
         Utils.m_selthread = New Thread(AddressOf SelectThread)
         Utils.m_selthread.Priority = ThreadPriority.Highest
         Utils.m_selthread.Name = "SelectThread"
@@ -244,10 +244,10 @@ Partial Class MainForm
     Private Sub SelectThread()
         ' The folder is listed on the form's own thread: under Mono, controls changed from here
         ' while the form paints them crash the X11 and GDI+ libraries.
-        Invoke(New MethodInvoker(AddressOf m_SelectThread))
+        Invoke(New MethodInvoker(AddressOf ListSelectedFolder))
     End Sub
 
-    Private Sub m_SelectThread()
+    Private Sub ListSelectedFolder()
         CheckForIllegalCrossThreadCalls = False
         Utils.StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, If(Utils.m_status.Length > 3, Utils.m_status & " ~ " & "Loading...", "Loading..."))
         TreeViewDirs.Update()
@@ -256,8 +256,8 @@ Partial Class MainForm
         ListViewFiles.BeginUpdate()
         LabelLoading.Visible = True
         ' The root name is the first "/" segment of the selected path.
-        Utils.m_rootname = Utils.m_backwordpath.Split("/"c)(0)
-        ReadFolder(ListViewFiles, Utils.m_backwordpath)
+        Utils.m_rootname = Utils.m_currentpath.Split("/"c)(0)
+        ReadFolder(ListViewFiles, Utils.m_currentpath)
         ResizeListView()
         LabelLoading.Visible = False
         ListViewFiles.EndUpdate()
@@ -271,15 +271,15 @@ Partial Class MainForm
         If ListViewFiles.SelectedItems(0).Tag <> "..." AndAlso ListViewFiles.SelectedItems(0).Tag <> "/" Then
             ' Only folders are opened; files have a size text and are ignored here.
             If ListViewFiles.SelectedItems(0).SubItems(1).Text = "" Then
-                Utils.m_backwordpath = CStr(ListViewFiles.SelectedItems(0).Tag)
-                Utils.SelectFoundedNode(TreeViewDirs, Utils.m_backwordpath, True)
+                Utils.m_currentpath = CStr(ListViewFiles.SelectedItems(0).Tag)
+                Utils.SelectFoundedNode(TreeViewDirs, Utils.m_currentpath, True)
             End If
         Else
             If ListViewFiles.SelectedItems(0).Tag = "..." Then
                 ' Going up takes the parent of the current path, with "\" turned back to "/", and
                 ' selecting it reloads the list through AfterSelect.
-                Utils.m_backwordpath = Path.GetDirectoryName(Utils.m_backwordpath).Replace("\", "/")
-                Utils.SelectFoundedNode(TreeViewDirs, Utils.m_backwordpath, True)
+                Utils.m_currentpath = Path.GetDirectoryName(Utils.m_currentpath).Replace("\", "/")
+                Utils.SelectFoundedNode(TreeViewDirs, Utils.m_currentpath, True)
             End If
         End If
     End Sub
@@ -473,7 +473,7 @@ Partial Class MainForm
 
 #Region "Resize column listview bar"
 
-    Private Sub SplitContainer1_SplitterMoved(sender As Object, e As SplitterEventArgs) Handles SplitContainerSingleMode.SplitterMoved
+    Private Sub SplitContainerSingleMode_SplitterMoved(sender As Object, e As SplitterEventArgs) Handles SplitContainerSingleMode.SplitterMoved
         If Utils.list_content Then
             If ListViewFiles.IsHandleCreated Then
                 ResizeListView()

@@ -374,7 +374,7 @@ Partial Public Class MainForm
             m_error = False
 
             m_thread = New System.Threading.Thread(Sub() CheckIntegrityThread(filename))
-            m_thread.Name = "PkgSpliter"
+            m_thread.Name = "CheckIntegrityThread"
             m_thread.Start()
             Do While m_thread.IsAlive
                 Application.DoEvents()

@@ -461,8 +461,8 @@ Partial Public Class MainForm
 
                     Text = "PS4 Package Viewer - " & LabelName.Text
 
-                    Dim opusid As String = sfo.GetParam("CATEGORY").data
-                    Dim pkgtype = GetPkgType(opusid).ToString.Replace("_", "\")
+                    Dim category As String = sfo.GetParam("CATEGORY").data
+                    Dim pkgtype = GetPkgType(category).ToString.Replace("_", "\")
                     Dim pkgver As String = If(sfo.ContainsParam("VERSION"), "- v" & sfo.GetParam("VERSION").data, "")
 
                     ' Patches show APP_VER in place of VERSION.
@@ -489,7 +489,7 @@ Partial Public Class MainForm
                     Else
                         If Not official Then
 
-                            If opusid.ToLower <> "ac" Then
+                            If category.ToLower <> "ac" Then
                                 m_pkgstatus = "Bad ( " & If(fsize > m_pkgsize, "Oversized", "Undersized") & " )"
 
                                 ' The "Splited" tag is added only when the file is exactly

@@ -20,7 +20,7 @@ Partial Public Class MainForm
     Private Sub PkgMerger(ByVal filelist As ArrayList, ByVal ofilename As String)
         ' The Extra menu's enabled state is saved here and restored at the end, whether the merge
         ' fails or not.
-        Dim copy As Boolean = ExtraToolStripMenuItem.Enabled
+        Dim extraenabled As Boolean = ExtraToolStripMenuItem.Enabled
         Try
             ExtraToolStripMenuItem.Enabled = False
 
@@ -52,7 +52,7 @@ Partial Public Class MainForm
             StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, ex.Message)
             logger.AppendLine(ex.Message)
         End Try
-        ExtraToolStripMenuItem.Enabled = copy
+        ExtraToolStripMenuItem.Enabled = extraenabled
     End Sub
 
     ''' <summary>
@@ -88,21 +88,21 @@ Partial Public Class MainForm
                 ' this fixed value. The list order is the join order.
                 If ReadUInt32(reader) <> 2135117396UL Then Throw New Exception("Not a valid package! ( Make sure that this is a base PS4 package, not the splited one! )")
             End Using
-            Using inputstream As New FileStream(ofilename, FileMode.CreateNew, FileAccess.Write, FileShare.Read)
+            Using outputstream As New FileStream(ofilename, FileMode.CreateNew, FileAccess.Write, FileShare.Read)
                 For Each item In filelist
                     Using infilestream As New FileStream(item, FileMode.Open, FileAccess.Read, FileShare.Read)
                         Dim data As Byte() = New Byte(524287) {}
-                        Dim rr As Int32 = infilestream.Read(data, Nothing, data.Length)
-                        While rr > 0
-                            inputstream.Write(data, Nothing, rr)
-                            rr = infilestream.Read(data, Nothing, data.Length)
+                        Dim bytesread As Int32 = infilestream.Read(data, Nothing, data.Length)
+                        While bytesread > 0
+                            outputstream.Write(data, Nothing, bytesread)
+                            bytesread = infilestream.Read(data, Nothing, data.Length)
                             ' The "#0%" format multiplies by 100. For example, 3 GiB written of 6
                             ' GiB total shows "50%".
-                            StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, Format(CDbl(CDbl(inputstream.Length) / CDbl(size)), "#0%") & " Merging...")
+                            StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, Format(CDbl(CDbl(outputstream.Length) / CDbl(size)), "#0%") & " Merging...")
                         End While
                     End Using
                 Next
-                StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, Format(CDbl(CDbl(inputstream.Length) / CDbl(size)), "#0%") & " Merging...")
+                StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, Format(CDbl(CDbl(outputstream.Length) / CDbl(size)), "#0%") & " Merging...")
             End Using
             m_pkgfile = ofilename
             StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, "Merging Complete, Size %".Replace("%", RoundBytes(CULng(New FileInfo(ofilename).Length), SizeFormats.Auto, 2)))
@@ -125,7 +125,7 @@ Partial Public Class MainForm
     ''' Split the package
     ''' </summary>
     Private Sub PkgSpliter(ByVal filename As String, ByVal output As String)
-        Dim copy As Boolean = ExtraToolStripMenuItem.Enabled
+        Dim extraenabled As Boolean = ExtraToolStripMenuItem.Enabled
         Try
             m_error = False
             m_thread = New Thread(Sub()
@@ -146,7 +146,7 @@ Partial Public Class MainForm
             StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, ex.Message)
             logger.AppendLine(ex.Message)
         End Try
-        ExtraToolStripMenuItem.Enabled = copy
+        ExtraToolStripMenuItem.Enabled = extraenabled
     End Sub
 
     ''' <summary>

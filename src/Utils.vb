@@ -61,7 +61,7 @@ Module Utils
     Public single_structure As Boolean
 
     Public m_rootname As String
-    Public m_backwordpath As String
+    Public m_currentpath As String
     Public m_selthread As System.Threading.Thread
 
     Public PkgCabinet As New List(Of PKGArchive)
@@ -170,14 +170,14 @@ Module Utils
         Return BitConverter.ToUInt16(bb, 0)
     End Function
 
-    Function ReadASCIIString(stream As Object, legth As Integer) As String
-        Dim bytes(legth - 1) As Byte
+    Function ReadASCIIString(stream As Object, length As Integer) As String
+        Dim bytes(length - 1) As Byte
         stream.Read(bytes, 0, bytes.Length)
         Return Text.Encoding.ASCII.GetString(bytes)
     End Function
 
-    Function ReadByte(stream As Object, legth As Integer) As Byte()
-        Dim bytes(legth - 1) As Byte
+    Function ReadByte(stream As Object, length As Integer) As Byte()
+        Dim bytes(length - 1) As Byte
         stream.Read(bytes, 0, bytes.Length)
         Return bytes
     End Function
