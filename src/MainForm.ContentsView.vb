@@ -25,7 +25,7 @@ Partial Class MainForm
         Utils.PkgCabinetFoldersCount = 0
         Utils.PkgCabinetFilesCount = 0
         Utils.PkgCabinetDecryptedSize = 0
-        Dim date_ As String, matches As MatchCollection
+        Dim matches As MatchCollection
         ' An entry is matched only when a carriage return follows its name. The date is optional,
         ' so a line with only type, size and name still matches.
         Dim regex As New Regex("(?<type>(F|D))\s+(?<size>\d+)\s+(?<date>(\d+\-\d+\-\d+\s+\d+[:]\d+[:]\d+))?\s+(?<name>.+)\r", RegexOptions.IgnoreCase)
@@ -35,7 +35,6 @@ Partial Class MainForm
             For Each mtch In matches
                 Dim lt As String = mtch.Groups("type").Value
                 Dim size As String = mtch.Groups("size").Value
-                date_ = mtch.Groups("date").Value
                 Dim name As String = mtch.Groups("name").Value
                 ' Folder entries are summed too. Their listed size is usually 0, and Val turns a
                 ' non-numeric size into 0.
@@ -44,14 +43,12 @@ Partial Class MainForm
                     ' Path.GetDirectoryName returns "\" on Windows, so each derived part is turned
                     ' back to "/" to keep one separator throughout.
                     Dim filename As String = name.Replace(Path.DirectorySeparatorChar, "/")
-                    Dim directory As String = Path.GetDirectoryName(filename).Replace(Path.DirectorySeparatorChar, "/")
-                    Dim filesize As String = size
                     ' Folder carries the root name and "/" separators because ReadFolder compares
                     ' it with the selected node's FullPath. Both must be spelled the same way for
                     ' a folder's contents to show.
                     Dim directoryfl As String = Path.GetDirectoryName(rootname + "/" + filename).Replace(Path.DirectorySeparatorChar, "/")
                     Dim actualname As String = Path.GetFileName(filename).Replace(Path.DirectorySeparatorChar, "/")
-                    Utils.PkgCabinet.Add(New PKGArchive(directoryfl, actualname, rootname + "/" + filename, PKGArchive.DataType.File, filesize))
+                    Utils.PkgCabinet.Add(New PKGArchive(directoryfl, actualname, rootname + "/" + filename, PKGArchive.DataType.File, size))
                     Utils.PkgCabinetFilesCount += 1
                 Else
                     Dim filename As String = name
@@ -182,7 +179,6 @@ Partial Class MainForm
                 folderscount += 1
             End If
         Next
-        Dim counter As Integer = 0
         For Each p As PKGArchive In searchResults
             ext = Path.GetExtension(p.FullPath)
             If p.Type = PKGArchive.DataType.File Then
@@ -193,11 +189,6 @@ Partial Class MainForm
                 item.ImageKey = If(ext.ToLower() = ".png", "png", If(ext.ToLower() = ".sfo", "sfo", If(ext.ToLower() = ".mp4", "mp4", If(ext.ToLower() = ".wav", "wav", "file"))))
                 lvctrl.Items.Add(item)
                 filescount += 1
-                If counter >= 250 Then
-                    counter = 0
-                Else
-                    counter += 1
-                End If
             End If
         Next
         Dim status As String = "..."
@@ -315,7 +306,7 @@ Partial Class MainForm
 #Region "Search"
     Private Sub TextBoxExFind_KeyUp(sender As Object, e As KeyEventArgs) Handles TextBoxExFind.KeyUp
         If (e.KeyData = Keys.Enter) Then
-            If (CType(TextBoxExFind, TextBox).Text <> "") Then
+            If (TextBoxExFind.Text <> "") Then
 
                 ListViewFiles.Items.Clear()
                 ListViewFiles.Update()
@@ -327,7 +318,7 @@ Partial Class MainForm
                 TreeViewDirs.BackColor = Color.FromArgb(244, 244, 244)
                 LabelLoading.Text = "Searching..."
                 LabelLoading.Visible = True
-                Dim str As String = CType(TextBoxExFind, TextBox).Text
+                Dim str As String = TextBoxExFind.Text
                 m_searchthread = New Thread(
                     Sub()
                         SearchFiles(str)
@@ -356,7 +347,7 @@ Partial Class MainForm
     End Sub
 
     Public Sub Search()
-        If (CType(TextBoxExFind, TextBox).Text <> "") Then
+        If (TextBoxExFind.Text <> "") Then
 
             ListViewFiles.Items.Clear()
             ListViewFiles.Update()
@@ -366,7 +357,7 @@ Partial Class MainForm
             TreeViewDirs.BackColor = Color.FromArgb(244, 244, 244)
             LabelLoading.Text = "Searching..."
             LabelLoading.Visible = True
-            Dim str As String = CType(TextBoxExFind, TextBox).Text
+            Dim str As String = TextBoxExFind.Text
             m_searchthread = New Thread(
                 Sub()
                     SearchFiles(str)
@@ -459,8 +450,8 @@ Partial Class MainForm
         Application.DoEvents()
     End Sub
 
-    Private Sub AddItems(ByVal [text] As String, ByVal subitemtext As String, ByVal tag As String, ByVal subitemtag As String, ByVal imgkey As String)
-        Dim item As ListViewItem = New ListViewItem([text])
+    Private Sub AddItems(ByVal text As String, ByVal subitemtext As String, ByVal tag As String, ByVal subitemtag As String, ByVal imgkey As String)
+        Dim item As ListViewItem = New ListViewItem(text)
         item.SubItems.Add(subitemtext)
         item.Tag = tag
         item.SubItems(1).Tag = subitemtag

@@ -10,15 +10,12 @@ Partial Public Class MainForm
     ''' </summary>
     Private Sub OpenPkgThread(ByVal eData As Object)
         CheckForIllegalCrossThreadCalls = False
-        Dim fn As String
 
-        For Each strItem As [String] In CType(eData, IEnumerable)
-            fn = strItem
-
-            If File.Exists(fn) AndAlso fn.ToLower().EndsWith(".pkg") Then
+        For Each strItem As String In eData
+            If File.Exists(strItem) AndAlso strItem.ToLower().EndsWith(".pkg") Then
                 ' BeginInvoke runs PkgLoader on the form's thread: under Mono, a label set from here
                 ' loses its repaint, and Invoke may still run inline while the form is loading.
-                BeginInvoke(New Action(Of String)(AddressOf PkgLoader), fn)
+                BeginInvoke(New Action(Of String)(AddressOf PkgLoader), strItem)
 
                 Exit For
             End If
@@ -60,7 +57,7 @@ Partial Public Class MainForm
             Dim filename = My.Computer.Clipboard.GetText()
             ' Splitting on CR alone still works for CRLF text, because Trim removes the LF left at
             ' each line's start. Only the first existing .pkg path is loaded.
-            For Each strItem As [String] In filename.Split(New [Char]() {Chr(13)})
+            For Each strItem As String In filename.Split(ControlChars.Cr)
                 strItem = strItem.Trim
                 If File.Exists(strItem) AndAlso strItem.ToLower.EndsWith(".pkg") Then
                     PkgLoader(strItem)
@@ -475,7 +472,7 @@ Partial Public Class MainForm
 
                     Dim pkgofficial As String = "( Fake )"
                     If official Then
-                        pkgofficial = If(pkg_debug = &H1E43, "( Official - DP )", "( Official )")
+                        pkgofficial = If(debugPkg, "( Official - DP )", "( Official )")
                     End If
 
                     Dim pkgregion As String = If(m_region.Length > 1, " " & m_region & " ", " ")
@@ -542,7 +539,7 @@ Partial Public Class MainForm
                 m_rootname = m_contentid.Substring(7, 9)
 
                 ' Debug packages never load their contents; the status only notes the skip.
-                If pkg_debug <> &H1E43 Then
+                If Not debugPkg Then
                     If (list_content) Then
                         StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ Loading Contents...")
 

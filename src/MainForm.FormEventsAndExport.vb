@@ -262,13 +262,10 @@ Partial Public Class MainForm
     End Sub
     Private Sub LoadCfg()
         Try
-            Dim cfgfile As String
             ' The settings file sits beside the executable with the same base name. For example,
             ' Viewer.exe uses Viewer.bin.
-            cfgfile = System.IO.Path.GetDirectoryName(Application.ExecutablePath) & System.IO.Path.DirectorySeparatorChar & System.IO.Path.GetFileNameWithoutExtension(Application.ExecutablePath) & ".bin"
-
-            If System.IO.File.Exists(cfgfile) Then
-                Using BR As New System.IO.BinaryReader(System.IO.File.OpenRead(cfgfile))
+            If System.IO.File.Exists(bin) Then
+                Using BR As New System.IO.BinaryReader(System.IO.File.OpenRead(bin))
                     ' BinaryReader.Read returns one decoded character, or -1 at end of file. A
                     ' short file therefore leaves the remaining flags at their defaults. A 0 byte
                     ' never clears a flag.
@@ -300,12 +297,9 @@ Partial Public Class MainForm
     End Sub
     Private Sub SaveCfg()
         Try
-            Dim cfgfile As String
-            cfgfile = System.IO.Path.GetDirectoryName(Application.ExecutablePath) & System.IO.Path.DirectorySeparatorChar & System.IO.Path.GetFileNameWithoutExtension(Application.ExecutablePath) & ".bin"
-
             ' OpenWrite does not truncate. This is harmless here because every save writes the
             ' same five bytes.
-            Using BW As New System.IO.BinaryWriter(File.OpenWrite(cfgfile))
+            Using BW As New System.IO.BinaryWriter(File.OpenWrite(bin))
                 ' GetBytes returns four little-endian bytes, and only the first is written, so
                 ' each flag takes one byte. The order must match the reads in LoadCfg.
                 BW.BaseStream.Write(If(save_update, BitConverter.GetBytes(1), BitConverter.GetBytes(0)), 0, 1)
@@ -347,16 +341,15 @@ Partial Public Class MainForm
 
         ' This looks for a file beside the executable with the same base name and a .dat
         ' extension. For example, Viewer.exe uses Viewer.dat.
-        Dim cid As String = Path.GetDirectoryName(Application.ExecutablePath) & Path.DirectorySeparatorChar & Path.GetFileNameWithoutExtension(Application.ExecutablePath) & ".dat"
         ' This runs after LoadCfg, so these unchecked marks replace any that LoadCfg restored.
-        If Not File.Exists(cid) Then
+        If Not File.Exists(dat) Then
             ExtraToolStripMenuItem.Enabled = False
             ExtraToolStripMenuItem.Visible = False
             ListContentsToolStripMenuItem.Checked = False
             HideImageToolStripMenuItem.Checked = False
             AskForPassToolStripMenuItem.Checked = False
         Else
-            If Decompress(File.ReadAllBytes(cid)) Is Nothing Then
+            If Decompress(File.ReadAllBytes(dat)) Is Nothing Then
                 ExtraToolStripMenuItem.Enabled = False
                 ExtraToolStripMenuItem.Visible = False
                 ListContentsToolStripMenuItem.Checked = False

@@ -92,17 +92,17 @@ Partial Public Class MainForm
                 For Each item In filelist
                     Using infilestream As New FileStream(item, FileMode.Open, FileAccess.Read, FileShare.Read)
                         Dim data As Byte() = New Byte(524287) {}
-                        Dim bytesread As Int32 = infilestream.Read(data, Nothing, data.Length)
+                        Dim bytesread As Int32 = infilestream.Read(data, 0, data.Length)
                         While bytesread > 0
-                            outputstream.Write(data, Nothing, bytesread)
-                            bytesread = infilestream.Read(data, Nothing, data.Length)
+                            outputstream.Write(data, 0, bytesread)
+                            bytesread = infilestream.Read(data, 0, data.Length)
                             ' The "#0%" format multiplies by 100. For example, 3 GiB written of 6
                             ' GiB total shows "50%".
-                            StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, Format(CDbl(CDbl(outputstream.Length) / CDbl(size)), "#0%") & " Merging...")
+                            StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, Format(outputstream.Length / size, "#0%") & " Merging...")
                         End While
                     End Using
                 Next
-                StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, Format(CDbl(CDbl(outputstream.Length) / CDbl(size)), "#0%") & " Merging...")
+                StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, Format(outputstream.Length / size, "#0%") & " Merging...")
             End Using
             m_pkgfile = ofilename
             StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, "Merging Complete, Size %".Replace("%", RoundBytes(CULng(New FileInfo(ofilename).Length), SizeFormats.Auto, 2)))
@@ -172,7 +172,7 @@ Partial Public Class MainForm
             ' including size. For example, 10 GiB gives i = 0, 4 and 8 GiB, so 3 parts, and an
             ' empty file gives 1. The count is only used in the final status text.
             For i As Long = 0 To size Step 4294967296
-                parts += CShort(1)
+                parts += 1
             Next
 
             Dim totalbyteread As Long = 0
@@ -180,11 +180,11 @@ Partial Public Class MainForm
                 Dim currentbyteread As Int64 = 0
                 ' VB array bounds are inclusive, so New Byte(524287) holds 524288 bytes (512 KiB).
                 Dim datablock As Byte() = New Byte(524287) {}
-                Dim bytesread As Int32 = reader.Read(datablock, Nothing, datablock.Length)
+                Dim bytesread As Int32 = reader.Read(datablock, 0, datablock.Length)
                 Dim splited As Int16 = 0
                 Dim writer As New FileStream(output & Path.DirectorySeparatorChar & Path.GetFileNameWithoutExtension(filename) & "_" & splited.ToString & Path.GetExtension(filename), FileMode.CreateNew, FileAccess.Write, FileShare.Read)
                 While bytesread > 0
-                    writer.Write(datablock, Nothing, bytesread)
+                    writer.Write(datablock, 0, bytesread)
                     currentbyteread += datablock.Length
                     totalbyteread += datablock.Length
                     ' The buffer for the next read is sized from the bytes still left before
@@ -200,16 +200,16 @@ Partial Public Class MainForm
                     ' nothing here deletes old parts.
                     If writer.Length = 4294967296 Then
                         writer.Close()
-                        splited += CShort(1)
+                        splited += 1
                         currentbyteread = 0
                         datablock = New Byte(524287) {}
                         writer = New FileStream(output & Path.DirectorySeparatorChar & Path.GetFileNameWithoutExtension(filename) & "_" & splited.ToString & Path.GetExtension(filename), FileMode.CreateNew, FileAccess.Write, FileShare.Read)
                     End If
-                    bytesread = reader.Read(datablock, Nothing, datablock.Length)
-                    StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, CInt(Math.Round((CDbl(totalbyteread / size) * 100), 0, MidpointRounding.AwayFromZero)) & "% Splitting...")
+                    bytesread = reader.Read(datablock, 0, datablock.Length)
+                    StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, CInt(Math.Round(totalbyteread / size * 100, 0, MidpointRounding.AwayFromZero)) & "% Splitting...")
                 End While
                 writer.Close()
-                StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, CInt(Math.Round((CDbl(totalbyteread / size) * 100), 0, MidpointRounding.AwayFromZero)) & "% Splitting...")
+                StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, CInt(Math.Round(totalbyteread / size * 100, 0, MidpointRounding.AwayFromZero)) & "% Splitting...")
             End Using
             Invoke(New MethodInvoker(Sub()
                                          FileToolStripMenuItem.Enabled = True

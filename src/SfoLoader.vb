@@ -72,13 +72,13 @@ Public Class SfoLoader
 
                 ' A UInt32 value always reads 4 bytes whatever dataLength says, and is kept as
                 ' decimal text, so data always holds a String.
-                If sfoParam.dataType = CInt(Param.Type.UInt32) Then
+                If sfoParam.dataType = Param.Type.UInt32 Then
                     sfoParam.data = br.ReadUInt32().ToString()
-                ElseIf sfoParam.dataType = CInt(Param.Type.String) Then
+                ElseIf sfoParam.dataType = Param.Type.String Then
 
                     ' With capacity &H80 all dataLength bytes are read and NULs removed; otherwise
                     ' the last byte is taken as the terminator and skipped.
-                    If CUInt(sfoParam.dataCapacity) = &H80UI Then
+                    If sfoParam.dataCapacity = &H80UI Then
                         sfoParam.data = Encoding.UTF8.GetString(ReadBytesBounded(br, CInt(sfoParam.dataLength))).Replace(vbNullChar, "")
                     Else
                         sfoParam.data = Encoding.UTF8.GetString(ReadBytesBounded(br, CInt(sfoParam.dataLength) - 1))
@@ -133,11 +133,11 @@ Public Class SfoLoader
                             sfoParam.padding = CInt(dataTableOffset - (keyTableOffset + sfoParam.nameOffset + sfoParam.name.Length))
                         End If
 
-                        If sfoParam.dataType = CInt(Param.Type.UInt32) Then
+                        If sfoParam.dataType = Param.Type.UInt32 Then
                             sfoParam.data = br.ReadUInt32().ToString()
-                        ElseIf sfoParam.dataType = CInt(Param.Type.String) Then
+                        ElseIf sfoParam.dataType = Param.Type.String Then
 
-                            If CUInt(sfoParam.dataCapacity) = &H80UI Then
+                            If sfoParam.dataCapacity = &H80UI Then
                                 sfoParam.data = Encoding.UTF8.GetString(ReadBytesBounded(br, CInt(sfoParam.dataLength))).Replace(vbNullChar, "")
                             Else
                                 sfoParam.data = Encoding.UTF8.GetString(ReadBytesBounded(br, CInt(sfoParam.dataLength) - 1))

@@ -20,7 +20,7 @@ Public Class TRPReader
             Dim size As UInteger = ReadUInt32(br)
             For i As Integer = 0 To CInt(count) - 1
                 br.BaseStream.Seek(&H40 + i * size, SeekOrigin.Begin)
-                Dim name As String = Encoding.ASCII.GetString(br.ReadBytes(32)).TrimEnd(Chr(0))
+                Dim name As String = Encoding.ASCII.GetString(br.ReadBytes(32)).TrimEnd(ControlChars.NullChar)
                 Dim offset As ULong = ReadUInt64(br)
                 m_entries.Add(New Names(i, offset, ReadUInt64(br), name))
             Next

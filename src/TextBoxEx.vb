@@ -282,9 +282,6 @@ Public Class TextBoxEx
         End If
         'Create new bitmap of the size of this control
         _bitmap = New Bitmap(Me.ClientRectangle.Width, Me.ClientRectangle.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
-        Dim bmp As Bitmap = New Bitmap(Me.ClientRectangle.Width, Me.ClientRectangle.Height)
-        Dim temp As New Bitmap(Me.ClientRectangle.Width, Me.ClientRectangle.Height)
-        Dim rec As Rectangle = New Rectangle(0, 0, Me.ClientRectangle.Width, Me.ClientRectangle.Height)
 
         'Draw control to bitmap
         Dim g As Graphics = Graphics.FromImage(_bitmap)
@@ -299,11 +296,9 @@ Public Class TextBoxEx
             g.ReleaseHdc(hdc)
         Finally
             If g IsNot Nothing Then
-                DirectCast(g, IDisposable).Dispose()
+                g.Dispose()
             End If
         End Try
-        bmp.Dispose()
-        temp.Dispose()
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
@@ -350,7 +345,7 @@ Public Class TextBoxEx
             ' The button is 25 pixels wide and two pixels taller than the client area, placed at y
             ' = -1 against the right edge. For a 120x20 client area it is 25x22 at (95, -1).
             TextBoxButton.Size = New Size(25, Me.ClientSize.Height + 2)
-            TextBoxButton.Location = New Point(Me.ClientSize.Width - TextBoxButton.Width - 1 + 1, -1)
+            TextBoxButton.Location = New Point(Me.ClientSize.Width - TextBoxButton.Width, -1)
             TextBoxButton.FlatStyle = FlatStyle.Flat
             TextBoxButton.Cursor = Cursors.Default
             TextBoxButton.FlatAppearance.BorderSize = 0

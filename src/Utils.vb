@@ -351,11 +351,10 @@ Module Utils
     ''' </summary>
     Function ExportDat() As Boolean
         Try
-            Dim bin1 As String = System.IO.Path.GetDirectoryName(Application.ExecutablePath) + System.IO.Path.DirectorySeparatorChar + System.IO.Path.GetFileNameWithoutExtension(Application.ExecutablePath) + ".dat"
-            If File.Exists(bin1) Then
+            If File.Exists(dat) Then
                 Directory.CreateDirectory(dir_tmp)
                 Directory.CreateDirectory(dir_ext_tmp)
-                Using br As BinaryReader = New BinaryReader(New MemoryStream(Decompress(File.ReadAllBytes(bin1))))
+                Using br As BinaryReader = New BinaryReader(New MemoryStream(Decompress(File.ReadAllBytes(dat))))
                     Dim ps4pub_offset As UInt32 = ReadUInt32(br)
                     Dim ps4pub_size As UInt32 = ReadUInt32(br)
                     Dim di_offset As UInt32 = ReadUInt32(br)
@@ -386,11 +385,10 @@ Module Utils
             If (File.Exists(exe_orbis_tmp) AndAlso File.Exists(exe_di_tmp) AndAlso File.Exists(exe_sc_tmp)) Then
                 Return True
             Else
-                Dim bin1 As String = System.IO.Path.GetDirectoryName(Application.ExecutablePath) + System.IO.Path.DirectorySeparatorChar + System.IO.Path.GetFileNameWithoutExtension(Application.ExecutablePath) + ".dat"
-                If File.Exists(bin1) Then
+                If File.Exists(dat) Then
                     If Not Directory.Exists(dir_tmp) Then Directory.CreateDirectory(dir_tmp)
                     If Not Directory.Exists(dir_ext_tmp) Then Directory.CreateDirectory(dir_ext_tmp)
-                    Using br As BinaryReader = New BinaryReader(New MemoryStream(Decompress(File.ReadAllBytes(bin1))))
+                    Using br As BinaryReader = New BinaryReader(New MemoryStream(Decompress(File.ReadAllBytes(dat))))
                         Dim ps4pub_offset As UInt32 = ReadUInt32(br)
                         Dim ps4pub_size As UInt32 = ReadUInt32(br)
                         Dim di_offset As UInt32 = ReadUInt32(br)
