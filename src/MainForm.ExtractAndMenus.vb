@@ -180,9 +180,9 @@ Partial Public Class MainForm
     Private Sub ExtractSingleThread(filename As String, outpath As String, Optional singlefile As Boolean = False)
         Control.CheckForIllegalCrossThreadCalls = False
         Try
-            ' fileerror counts runs whose output says the extract succeeded. foldererror counts runs
+            ' succeeded counts runs whose output says the extract succeeded. failed counts runs
             ' whose output contains "Error".
-            Dim foldererror As Integer, fileerror As Integer
+            Dim failed As Integer, succeeded As Integer
 
             Dim estring As New System.Text.StringBuilder
             If ListViewFiles.SelectedItems.Count > 0 Then
@@ -256,9 +256,9 @@ Partial Public Class MainForm
                         result = rp.RunProc(exe, command, Nothing, False)
                         logger.AppendLine(result)
                         If result.Contains("Image extract succeeded") Then
-                            fileerror += 1
+                            succeeded += 1
                         ElseIf result.Contains("Error") Then
-                            foldererror += 1
+                            failed += 1
                         End If
                     End If
                 Next
@@ -299,17 +299,17 @@ Partial Public Class MainForm
                 result = rp.RunProc(exe, command, Nothing, False)
                 logger.AppendLine(result)
                 If result.Contains("Image extract succeeded") Then
-                    fileerror += 1
+                    succeeded += 1
                 ElseIf result.Contains("Error") Then
-                    foldererror += 1
+                    failed += 1
                 End If
             End If
 
             ' Failures alongside successes show the failure count. Failures with no success show a
             ' general error. No failures report completion, even if no run printed the success text.
-            If foldererror > 0 Then
-                If fileerror > 0 Then
-                    Call StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ " & "Extracting Complete With # Error(s).".Replace("#", foldererror))
+            If failed > 0 Then
+                If succeeded > 0 Then
+                    Call StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ " & "Extracting Complete With # Error(s).".Replace("#", failed))
                 Else
                     Call StatusStripTextUpdate(StatusStripStatus, ToolStripStatusLabelStatus, m_status & " ~ Error While Extracting Files.")
                 End If

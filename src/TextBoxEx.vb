@@ -3,10 +3,6 @@ Imports System.Drawing.Drawing2D
 Imports System.Windows.Forms
 Imports System.Drawing.Text
 Imports System.ComponentModel.Design
-Imports PG = System.ComponentModel.CategoryAttribute
-Imports DN = System.ComponentModel.DisplayNameAttribute
-Imports DE = System.ComponentModel.DescriptionAttribute
-Imports DV = System.ComponentModel.DefaultValueAttribute
 
 
 ''' <summary>
@@ -24,7 +20,7 @@ Public Class TextBoxEx
 #End Region
   
 #Region "Fields"
-    <PG("CueBanner"), DN("Cue"), DE("Set the Cue Banner String"), DV(GetType(String), ""), Browsable(True)>
+    <Category("CueBanner"), DisplayName("Cue"), Description("Set the Cue Banner String"), DefaultValue(GetType(String), ""), Browsable(True)>
     Public Property Cue As String
         Get
             Return _cue
@@ -35,7 +31,7 @@ Public Class TextBoxEx
             Me.Invalidate(True)
         End Set
     End Property
-    <PG("CueBanner"), DN("CueFont"), DE("Application Font"), DV(GetType(Font), "Tahoma, 8pt"), Browsable(True)>
+    <Category("CueBanner"), DisplayName("CueFont"), Description("Application Font"), DefaultValue(GetType(Font), "Tahoma, 8pt"), Browsable(True)>
     Public Property CueFont As Font
         Get
             Return _cue_font
@@ -46,7 +42,7 @@ Public Class TextBoxEx
         End Set
     End Property
 
-    <PG("CueBanner"), DN("CueItalic"), DE("Use Italic Style for Cue Banner"), DV(True), Browsable(True)>
+    <Category("CueBanner"), DisplayName("CueItalic"), Description("Use Italic Style for Cue Banner"), DefaultValue(True), Browsable(True)>
     Public Property CueItalic As Boolean
         Get
             Return _cue_italic
@@ -56,7 +52,7 @@ Public Class TextBoxEx
             Me.Invalidate(True)
         End Set
     End Property
-    <PG("CueBanner"), DN("CueBold"), DE("Use Bold Style for Cue Banner"), DV(False), Browsable(True)>
+    <Category("CueBanner"), DisplayName("CueBold"), Description("Use Bold Style for Cue Banner"), DefaultValue(False), Browsable(True)>
     Public Property CueBold As Boolean
         Get
             Return _cue_bold
@@ -67,7 +63,7 @@ Public Class TextBoxEx
         End Set
     End Property
 
-    <PG("CueBanner"), DN("CueColor"), DE("Choose Cue Banner Color"), DV(GetType(Color), "Gray"), Browsable(True)>
+    <Category("CueBanner"), DisplayName("CueColor"), Description("Choose Cue Banner Color"), DefaultValue(GetType(Color), "Gray"), Browsable(True)>
     Public Property CueColor As Color
         Get
             Return _cue_color
@@ -77,7 +73,7 @@ Public Class TextBoxEx
             Me.Invalidate(True)
         End Set
     End Property
-    <PG("CueBanner"), DN("CueVisibleOnMouseClick"), DE("Show Cue Banner when focused or when Mouse Click"), DV(False), Browsable(True)>
+    <Category("CueBanner"), DisplayName("CueVisibleOnMouseClick"), Description("Show Cue Banner when focused or when Mouse Click"), DefaultValue(False), Browsable(True)>
     Public Property CueVisibleOnMouseClick As Boolean
         Get
             Return _cue_onmouseclick
@@ -123,7 +119,7 @@ Public Class TextBoxEx
 #End Region
 
 #Region "Button Properties"
-    <DN("Enabled"), DE("Enable or Disable the Button"), DV(False), Browsable(True), PG("TextBoxButton")>
+    <DisplayName("Enabled"), Description("Enable or Disable the Button"), DefaultValue(False), Browsable(True), Category("TextBoxButton")>
     Public Property ButtonEnabled As Boolean
         Get
             Return _btn_enabled
@@ -134,7 +130,7 @@ Public Class TextBoxEx
         End Set
     End Property
 
-    <DN("Image"), DE("Set the Button Image"), DV(GetType(Image), Nothing), Browsable(True), PG("TextBoxButton")>
+    <DisplayName("Image"), Description("Set the Button Image"), DefaultValue(GetType(Image), Nothing), Browsable(True), Category("TextBoxButton")>
     Public Property ButtonImage As Image
         Get
             Return _btn_img
@@ -146,7 +142,7 @@ Public Class TextBoxEx
     End Property
 
 
-    <DN("MouseOverBackColor"), DE("Set the Button Hover Color"), DV(GetType(Color), "224, 224, 224"), Browsable(True), PG("TextBoxButton")>
+    <DisplayName("MouseOverBackColor"), Description("Set the Button Hover Color"), DefaultValue(GetType(Color), "224, 224, 224"), Browsable(True), Category("TextBoxButton")>
     Public Property ButtonHoverColor As Color
         Get
             Return _btn_hovercolor
@@ -158,7 +154,7 @@ Public Class TextBoxEx
     End Property
 
 
-    <DN("MouseDownBackColor"), DE("Set the Button Press Color"), DV(GetType(Color), "234, 234, 234"), Browsable(True), PG("TextBoxButton")>
+    <DisplayName("MouseDownBackColor"), Description("Set the Button Press Color"), DefaultValue(GetType(Color), "234, 234, 234"), Browsable(True), Category("TextBoxButton")>
     Public Property ButtonPressColor As Color
         Get
             Return _btn_presscolor
@@ -170,7 +166,7 @@ Public Class TextBoxEx
     End Property
 
 
-    <DN("ButtonBackColor"), DE("Set the Button Back Color"), DV(GetType(Color), "240, 240, 240"), Browsable(True), PG("TextBoxButton")>
+    <DisplayName("ButtonBackColor"), Description("Set the Button Back Color"), DefaultValue(GetType(Color), "240, 240, 240"), Browsable(True), Category("TextBoxButton")>
     Public Property ButtonBackColor As Color
         Get
             Return _btn_backcolor
